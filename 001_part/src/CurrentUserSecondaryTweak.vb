@@ -1,0 +1,37 @@
+Imports Microsoft.Win32
+Imports Interfaces
+Imports Localizator
+
+Public Class CurrentUserSecondaryTweak
+    Inherits RegistryTweakBase
+    Implements IBooleanTweaker
+
+#Region "description"
+
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+        Get
+            Return SG.Tr(StringLookup.a("", 0), 2416, New Object() {})
+        End Get
+    End Property
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
+        Get
+            Return SG.Tr(StringLookup.a("", 1), 2417, New Object() {})
+        End Get
+    End Property
+#End Region
+
+#Region "Tweak"
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+        Get
+            RegistryTweakBase._baseKey = Registry.CurrentUser
+            Return RegistryTweakBase.RegistryFlagHelper.IsFlagSet(StringLookup.a("", 6), StringLookup.a("", 3))
+        End Get
+        Set(ByVal value As Boolean)
+            RegistryTweakBase._baseKey = Registry.CurrentUser
+            RegistryTweakBase.RegistryFlagHelper.SetFlag(StringLookup.a("", 6), StringLookup.a("", 0), value)
+
+        End Set
+    End Property
+#End Region
+
+End Class

@@ -1,0 +1,22 @@
+Imports Interfaces
+
+Public Class ExternalProgramLauncher
+    Implements IProgramsLauncher
+
+    Public ReadOnly Property Name As String Implements IProgramsLauncher.DisplayName
+        Get
+            Return StringLookup.a("¢", 1)
+        End Get
+    End Property
+
+    Public ReadOnly Property Description As String Implements IProgramsLauncher.Details
+        Get
+            Return StringLookup.a("µ", 8)
+        End Get
+    End Property
+
+    Public Sub Launch() Implements IProgramsLauncher.Launch
+        System.Diagnostics.Process.Start(StringLookup.a("≥", 3))
+    End Sub
+
+End Class

@@ -1,0 +1,39 @@
+Imports Microsoft.Win32
+Imports Interfaces
+Imports Localizator
+
+Public Class LocalMachineFlagTweak3
+    Inherits RegistryTweakBase
+    Implements IBooleanTweaker
+
+#Region "description"
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+        Get
+            Return SG.Tr(StringLookup.a("", 2), 2407, New Object() {})
+        End Get
+    End Property
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
+        Get
+            Return SG.Tr(StringLookup.a("", 6), 2408, New Object() {})
+        End Get
+    End Property
+#End Region
+
+#Region "Tweak"
+
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+        Get
+            RegistryTweakBase._baseKey = Registry.LocalMachine
+            Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, StringLookup.a("", 3), StringLookup.a("", 3))
+
+        End Get
+        Set(ByVal value As Boolean)
+            RegistryTweakBase._baseKey = Registry.LocalMachine
+            RegistryTweakBase.RegistryFlagHelper.SetZeroFlag(True, StringLookup.a("", 4), StringLookup.a("", 8), value)
+        End Set
+    End Property
+
+
+#End Region
+
+End Class

@@ -1,0 +1,41 @@
+Imports Microsoft.Win32
+Imports Localizator
+Imports Interfaces
+
+Public Class MachinePolicyTweaker
+    Implements IBooleanTweaker
+
+    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+        Get
+            Return SG.Tr(StringLookup.a("¶", 4), 2340)
+        End Get
+    End Property
+
+    Public ReadOnly Property Description As String Implements ITweaker.Details
+        Get
+            Return SG.Tr(StringLookup.a("¶", 4), 2341)
+        End Get
+    End Property
+
+    Public Property IsEnabled As Boolean Implements IBooleanTweaker.Value
+        Get
+            Dim v = Convert.ToInt32(SystemTweakHelper.GetRegistryValueOrDefault(Registry.LocalMachine, StringLookup.a("¢", 1), StringLookup.a("¤", 0), 0))
+            Select Case v
+                Case 4
+                    Return True
+                Case 2
+                    Return False
+                Case Else
+                    Return Not True
+            End Select
+        End Get
+        Set(value As Boolean)
+            If value = True Then
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¤", 0), StringLookup.a("¶", 4), 4, RegistryValueKind.DWord)
+            Else
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¢", 1), StringLookup.a("¦", 8), 2, RegistryValueKind.DWord)
+            End If
+        End Set
+    End Property
+
+End Class

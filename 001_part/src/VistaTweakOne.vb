@@ -1,0 +1,31 @@
+Imports Interfaces
+
+<VistaOnly()>
+Public Class VistaTweakOne
+	Inherits RegistryTweakBase
+	Implements IBooleanTweaker
+
+	Public ReadOnly Property Title$ Implements IBooleanTweaker.Name
+		Get
+			Return Localizator.SG.Tr("Disable balloon tips on login screen", 2254)
+		End Get
+	End Property
+
+	Public ReadOnly Property Description() As String Implements IBooleanTweaker.Description
+		Get
+			Return ""
+		End Get
+	End Property
+
+	Public Property Enabled As Boolean Implements IBooleanTweaker.IsEnable
+		Get
+			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
+			Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, "", "")
+		End Get
+
+		Set(ByVal value As Boolean)
+			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
+			RegistryTweakBase.RegistryFlagHelper.SetZeroFlag(True, "Software\Microsoft\Windows\CurrentVersion\UnreadMail\LogonUI", "", value)
+		End Set
+	End Property
+End Class

@@ -1,0 +1,601 @@
+Imports Microsoft.Win32
+Imports System.IO
+
+Public Class FileCleaner
+    Inherits BackgroundScanner(Of FileSystemItem)
+
+#Region " Константы "
+#End Region
+
+#Region " Приватные члены "
+    '' путь корня папки  
+    Dim rootPath As String
+    Dim checkEnabled As Boolean
+    Private currentShortcut As ShortcutFile
+    Private protectedPatterns As ArrayList
+
+#Region " Поведения"
+#End Region
+
+
+#End Region
+
+#Region " Конструктор + Инициализация "
+    Public Sub New(ByVal pathtag As String)
+        '' путь тэга 
+        Me.rootPath = pathtag & "\"
+
+        Me.protectedPatterns = New ArrayList
+        Me.protectedPatterns.Add(StringDecryptor.Decode("", 8))
+        Me.protectedPatterns.Add(StringDecryptor.Decode("", 1))
+
+        Me.checkEnabled = Me.getBadges
+    End Sub
+#End Region
+
+#Region " Перегруженные методы "
+#End Region
+
+#Region " Скан "
+
+    Protected Overrides Sub Execute()
+        '' сканируем папки программ
+        If PlatformCheck.CheckRegistryKey(StringDecryptor.Decode("", 0)) Then
+            SearchApps()
+        End If
+
+        If Not CleanerConfig.Options.SandBox Then
+            ''если песочница, то пропускаем 
+            ScanRoot(Me.rootPath)
+        End If
+    End Sub
+
+    Private Sub SearchApps()
+        System.Console.WriteLine(StringDecryptor.Decode("", 5))
+        Dim prog As String
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Microsoft\Active Setup\Installed Components") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 4))
+
+            prog = Environment.GetEnvironmentVariable("Programfiles")
+
+            prog = prog & "\Xsoft"
+            Checkpath(prog, StringDecryptor.Decode("", 3))
+        End If
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Microsoft\Active Setup\Installed Components") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 5))
+
+            prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Active Setup\Installed Components\{22d6f312-b0f6-11d0-94ab-0080c74c7e95}", "Installer", "НЕНАШЕЛ"), String)
+            Checkpath(prog, "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Active Setup\Installed Components\{22d6f312-b0f6-11d0-94ab-0080c74c7e95}")
+
+            prog = DirectCast(Microsoft.Win32.Registry.GetValue(StringDecryptor.Decode("", 3), StringDecryptor.Decode("", 8), StringDecryptor.Decode("", 1)), String)
+            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 1115, New Object() {}))
+        End If
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Service") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 7))
+
+            prog = Environment.GetEnvironmentVariable("Programfiles")
+
+            prog = prog & "\Service"
+            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 6), 2194, New Object() {}))
+
+            '' Папки программ на диске корня
+            If prog(0) <> Me.rootPath(0) Then
+                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 7), Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2194, New Object() {}))
+                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 5), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
+                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 6), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
+            End If
+        End If
+
+        If PlatformCheck.CheckRegistryKey(StringDecryptor.Decode("", 4)) Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 0))
+            prog = Me.rootPath(0) & StringDecryptor.Decode("", 6)
+            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2195, New Object() {}))
+        End If
+
+        If PlatformCheck.CheckRegistryKey(StringDecryptor.Decode("", 6)) Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 2))
+            prog = Environment.GetEnvironmentVariable(StringDecryptor.Decode("", 4))
+            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2196, New Object() {}))
+        End If
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes\Client.Docs.Netok.Document.34.1") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 0))
+
+            prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Classes\Client.Docs.Netok.Document.34.1\shell\open\Command", StringDecryptor.Decode("", 1), "НЕНАШЕЛ"), String)
+
+            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\Software\Classes\Client.Docs.Netok.Document.34.1\shell\open\Command", 2197, New Object() {}))
+        End If
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Microsoft\Shared Documents") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 8))
+            prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Shared Documents", Localizator.SG.Tr(StringDecryptor.Decode("", 1), 2198, New Object() {}), "НЕНАШЕЛ"), String)
+
+            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Shared Documents", 2198, New Object() {}))
+        End If
+
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes.exe\shell\open\command") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 2))
+            prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Classes.exe\shell\open\command", StringDecryptor.Decode("", 1), "НЕНАШЕЛ"), String)
+
+            If prog.Length > 1 Then
+                prog = prog & "\"
+            End If
+            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Classes.exe\shell\open\command", 2199, New Object() {}))
+
+        End If
+
+        '' технический блок 
+        If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes\exe\Shell\open\command") Then
+            System.Console.WriteLine(StringDecryptor.Decode("", 7))
+            InstallSoft()
+        End If
+
+        System.Console.WriteLine(StringDecryptor.Decode("", 0))
+    End Sub
+
+    ''' <summary>
+    ''' Ищет не стандартные папки в Program Files
+    ''' </summary>
+    Private Sub InstallSoft()
+        Try
+            If Me.rootPath(0) <> Environment.GetEnvironmentVariable("Programfiles")(0) Then
+                Return
+            End If
+
+            '' Папка некоторых программ 
+            Dim prog As String = Environment.GetEnvironmentVariable("Programfiles") & "\"
+
+            Dim flprogs As New FileInfo(prog)
+            If flprogs.Exists Then
+                Me.Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2200, New Object() {}), flprogs.Length)
+            End If
+
+            Dim prog2 As String = Environment.GetEnvironmentVariable("Appdatas") & "\"
+            Dim dirAppdatas As New DirectoryInfo(prog2)
+            If Not dirAppdatas.Exists Then
+                Return
+            End If
+            Dim inffiles() As FileInfo = dirAppdatas.GetFiles()
+            For Each Info As FileInfo In inffiles
+
+                MyBase.SetStatus(Info.FullName)
+                CheckCancelled()
+                Me.Checkpath(Info.FullName, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2201, New Object() {}), Info.Length)
+            Next
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Будет искать не стандартные папки по всем директориям
+    ''' </summary>
+    Private Sub Checkpath(ByVal itemPath As String, ByVal BelongsTo As String)
+        Try
+            System.Console.WriteLine("Path '{0}'", itemPath)
+
+            ''Просто ошибочный путь
+            If itemPath(0) <> Me.rootPath(0) Then Return
+
+            Dim Inf As New DirectoryInfo(itemPath)
+            If Not Inf.Exists Then Return
+            Dim inffiles() As FileInfo = Inf.GetFiles
+            System.Console.WriteLine("Files '{0}'", inffiles.Length)
+
+            For Each Info As FileInfo In inffiles
+                System.Console.WriteLine("File '{0}'", Info.FullName)
+                Try
+                    MyBase.SetStatus(Info.FullName)
+                    CheckCancelled()
+                    Me.Checkpath(Info.FullName, String.Concat(BelongsTo, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2202, New Object() {})), Info.Length)
+
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+
+            Next
+            '' Ищет разные папки
+            Dim dirinff() As DirectoryInfo = Inf.GetDirectories()
+            For Each dirinfo As DirectoryInfo In dirinff
+                Me.Checkpath(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
+            Next
+
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Получает размер папки
+    ''' </summary>
+    Private Shared Function getDirectorySize(ByVal DirInfo As DirectoryInfo) As Int64
+        Dim Size As Int64 = 0
+        Dim inffiles() As FileInfo = DirInfo.GetFiles
+        For Each Info As FileInfo In inffiles
+            Size = Size + Info.Length
+        Next
+        '' папки 
+        Dim infodirs() As DirectoryInfo = DirInfo.GetDirectories
+        For Each infodir As DirectoryInfo In infodirs
+            Size = Size + getDirectorySize(infodir)
+        Next
+
+        Return Size
+    End Function
+
+    ''' <summary>
+    ''' Make plack if we must show file
+    ''' </summary>
+    Private Sub Checkpath(ByVal itemPath As String, ByVal BelongsTo As String, ByVal Size As Int64)
+        Try
+            Dim attr As FileAttributes = File.GetAttributes(itemPath)
+            Dim isaFile As Boolean = (attr And FileAttributes.Directory) <> FileAttributes.Directory
+            If isaFile Then
+
+                Dim FileInf As New FileInfo(itemPath)
+
+                '' Пропускаем файлы, которые свежее 3 дней 
+                If (FileInf.LastWriteTime.AddDays(3) > Date.Now) Then Return
+
+            Else
+                '' Пропускаем папки, которые последний раз изменяли в последние 3 дня 
+                Dim dirInfo As New DirectoryInfo(itemPath)
+                If (dirInfo.LastWriteTime.AddDays(3) > Date.Now) Then Return
+
+            End If
+
+            Dim item As New FileSystemItem(isaFile, itemPath, Size, BelongsTo, CleanerConfig.PathInspector.GetFileAccessTime(itemPath))
+            MyBase.ReportProgress(item)
+            CheckCancelled()
+
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' If This folder not good - 
+    ''' </summary>
+    Private Function CheckFolderName(ByVal itemPath As String) As Boolean
+        CheckFolderName = False
+        Try
+            '' Пропускаем папки автозагрузки в профилях всех пользователей
+            Dim fileName As String = Path.GetFileName(itemPath)
+            If fileName IsNot Nothing Then
+                Select Case fileName.ToLower
+                    Case "autorun"
+                        If Me.checkEnabled Then Return True
+                    Case "startup", "all users"
+                        Return False
+                End Select
+            End If
+
+            '' Основная проверка здесь 
+            Dim BolPapkiProgramm As Boolean
+            Dim BolPapkiPerezagruzki As Boolean
+
+            BolPapkiProgramm = CleanerConfig.PathInspector.IsSystemFile(itemPath)
+            BolPapkiPerezagruzki = CleanerConfig.PathInspector.IsHiddenFile(itemPath)
+
+            If CleanerConfig.Options.bpapki = True And CleanerConfig.Options.SVchost = False Then
+
+                If Not BolPapkiProgramm Then CheckFolderName = True
+                Return CheckFolderName
+            End If
+
+            If CleanerConfig.Options.SVchost = True And CleanerConfig.Options.bpapki = False Then
+
+                If Not BolPapkiPerezagruzki Then CheckFolderName = True
+                Return CheckFolderName
+            End If
+
+
+            If CleanerConfig.Options.bpapki = True And CleanerConfig.Options.SVchost = True Then
+
+                If Not BolPapkiProgramm And Not BolPapkiPerezagruzki Then CheckFolderName = True
+                Return CheckFolderName
+            End If
+
+
+            If CleanerConfig.Options.bpapki = False And CleanerConfig.Options.SVchost = False Then
+                ''Обычный режим
+                ''Значит показываем всё 
+                Return True
+            End If
+
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+        Return CheckFolderName
+    End Function
+
+
+    ''' <summary>
+    ''' Отбросим нездоровье
+    ''' </summary>
+    Private Function CheckFolderNameBad(ByVal itemPath As String) As Boolean
+        CheckFolderNameBad = False
+
+        Try
+            If (CleanerConfig.PathInspector.IsCleanableDirectory(itemPath) = False) AndAlso (CleanerConfig.PathInspector.IsHiddenDirectory(itemPath) = False) AndAlso
+                    (InStr(itemPath.ToLower, "microsoft.net") = 0) AndAlso (InStr(itemPath.ToLower, "adobe") = 0) AndAlso
+                    (InStr(itemPath.ToLower, "common files") = 0) AndAlso (InStr(itemPath.ToLower, "windows") = 0) Then
+                Return True
+            End If
+
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+        Return CheckFolderNameBad
+    End Function
+
+    Private Function getBadges() As Boolean
+        Return True
+    End Function
+
+
+    Private Function TypeShortcut(ByVal itemPath As String) As Boolean
+        TypeShortcut = False
+
+        Try
+            Dim ext As String = Path.GetExtension(itemPath)
+            If ext IsNot Nothing AndAlso ext.ToLower = ".lnk" Then
+                Me.currentShortcut = New ShortcutFile(itemPath)
+                Dim Checkpath2 As String = Path.GetFileNameWithoutExtension(Me.currentShortcut.FromPath)
+
+                '' Ярлык указывает на несуществующий объект
+                If Checkpath2 IsNot Nothing AndAlso
+                    (Checkpath2(0) <> "{"c) AndAlso
+                    (Not File.Exists(Me.currentShortcut.FromPath)) AndAlso
+                    (Not File.Exists(itemPath(0) & (Me.currentShortcut.FromPath.Remove(0, 1)))) Then
+                    Return True
+
+                End If
+            End If
+
+
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+        Return TypeShortcut
+
+    End Function
+
+    Private Function isBadFolder(ByVal itemPath As String) As Boolean
+        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count = 0 Then
+            Return False
+        End If
+
+        Try
+            For Each name As String In CleanerConfig.Options.BadFF
+                Try
+                    Dim fileName As String = Path.GetFileName(itemPath)
+                    If fileName IsNot Nothing AndAlso fileName.ToLower Like name.ToLower Then
+                        Return True
+                    End If
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+
+            Next
+            Return False
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+        Return False
+    End Function
+
+    Private Function isNotBadFolderPathName(ByVal itemPath As String) As Boolean
+        isNotBadFolderPathName = False
+        '' Пропускаем программы
+        Try
+            For Each FilePathName As String In CleanerConfig.Options.badfilebadpapki
+                '' Если путь совпадает
+                Try
+                    If InStr(itemPath.ToLower, FilePathName.ToLower) > 0 Then
+                        Return True
+                    End If
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+            Next
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+
+
+        '' Пропускаем папки проводника 
+        If CleanerConfig.Options.papkiprovodnika Then
+            Try
+                ''Пропускаем папки Temp и папки windows
+                If (InStr(itemPath.ToLower, System.IO.Path.GetTempPath().ToLower) > 0) OrElse (InStr(itemPath.ToLower,
+                        (System.IO.Directory.GetParent(System.Environment.SystemDirectory).ToString & "\").ToLower) > 0) Then
+                    isNotBadFolderPathName = True
+                Else
+                    Return False
+                End If
+
+            Catch e As AbortException
+                Throw
+            Catch e As Exception
+                ErrorLogger.ShowException(e)
+            End Try
+        End If
+
+        Return isNotBadFolderPathName
+    End Function
+
+    Private Function CheckNameBadFolder(ByVal itemPath As String) As Boolean
+        Try
+            For Each badfilename As String In Me.protectedPatterns
+                Try
+                    Dim fileName As String = Path.GetFileName(itemPath)
+                    If fileName IsNot Nothing AndAlso fileName.ToLower Like badfilename.ToLower Then
+                        Return True
+                    End If
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+
+            Next
+            Return False
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+        Return False
+    End Function
+
+
+    Private Sub _scanFolder(ByVal itemPath As String)
+        Try
+            Dim ext As String
+            For Each fileName As String In Directory.GetFiles(itemPath, "*.*")
+                Try
+                    MyBase.SetStatus(fileName)
+                    CheckCancelled()
+                    If CheckFolderName(fileName) = True Then
+                        If isBadFolder(fileName) Then
+                            ''Расширение определяем по файлу 
+                            ext = Path.GetExtension(fileName)
+                            If ext IsNot Nothing Then
+                                Checkpath(fileName, ext.ToUpper.Remove(0, 1) & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2202, New Object() {}), CleanerConfig.PathInspector.GetFileSize(fileName))
+                            End If
+                        ElseIf CleanerConfig.Options.BadShortcuts = True Then
+                            If TypeShortcut(fileName) Then Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
+                        Else
+                            If CleanerConfig.Options.EmptyFiles = True Then
+                                If Math.Abs(CDbl(CleanerConfig.PathInspector.GetFileSize(fileName)) - 0) < 0.01 _
+                                    AndAlso (InStr(fileName.ToLower,
+                                                   StringDecryptor.Decode("", 2)) = 0) Then
+
+                                    Checkpath(fileName, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2206, New Object() {}), 0)
+                                End If
+                            End If
+                        End If
+                        CheckCancelled()
+                    End If
+
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+
+            Next
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+
+    End Sub
+
+    Private Sub SearchFiles(ByVal itemPath As String)
+        _scanFolder(itemPath)
+        ScanFolder(itemPath)
+    End Sub
+
+    Private Sub ScanFolder(ByVal itemPath As String)
+        Try
+            For Each folder As String In Directory.GetDirectories(itemPath)
+                Dim found As Boolean = False
+                Try
+                    If CleanerConfig.PathInspector.IsCleanableDirectory(folder) = False Then
+                        If isNotBadFolderPathName(folder) = False Then
+                            Try
+                                If CleanerConfig.Options.DownLoadPapki = True Then
+                                    If CheckNameBadFolder(folder) Then
+                                        Checkpath(folder, StringDecryptor.Decode("", 4), CleanerConfig.PathInspector.GetDirectorySize(folder))
+                                        found = True
+                                    End If
+                                End If
+                            Catch e As AbortException
+                                Throw
+                            Catch e As Exception
+                                ErrorLogger.ShowException(e)
+                            End Try
+                            ''Эта процедура показывает только пустые папки 
+                            If Not found AndAlso (CleanerConfig.Options.pustiePapki) AndAlso (CheckFolderNameBad(folder)) Then
+                                Try
+                                    If Directory.GetFileSystemEntries(folder).Length = 0 Then
+                                        Checkpath(folder, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2207, New Object() {}), 0)
+                                        found = True
+                                    End If
+                                Catch e As AbortException
+                                    Throw
+                                Catch e As Exception
+                                    ErrorLogger.ShowException(e)
+                                End Try
+                            End If
+                            If Not found Then
+                                CheckCancelled()
+                                _scanFolder(folder)
+                                ScanFolder(folder)
+                            End If
+
+                        End If
+
+                    End If
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.ShowException(e)
+                End Try
+                CheckCancelled()
+            Next
+        Catch e As AbortException
+            Throw
+        Catch e As Exception
+            ErrorLogger.ShowException(e)
+        End Try
+
+    End Sub
+
+    Private Sub ScanRoot(ByVal itemPath As String)
+        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count = 0 Then
+            If Not CleanerConfig.Options.UnusedFolders AndAlso Not CleanerConfig.Options.BadShortcuts AndAlso
+                    Not CleanerConfig.Options.pustiePapki AndAlso Not CleanerConfig.Options.UnusedFiles AndAlso
+                    Not CleanerConfig.Options.papkiprovodnika AndAlso Not CleanerConfig.Options.DownLoadPapki AndAlso
+                    Not CleanerConfig.Options.EmptyFiles Then
+                Return
+            End If
+        End If
+
+        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count > 0 OrElse
+                CleanerConfig.Options.BadShortcuts OrElse CleanerConfig.Options.pustiePapki OrElse
+                CleanerConfig.Options.DownLoadPapki OrElse CleanerConfig.Options.EmptyFiles Then
+            SearchFiles(itemPath)
+        End If
+    End Sub
+
+#End Region
+End Class

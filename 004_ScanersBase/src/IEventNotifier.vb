@@ -1,0 +1,3 @@
+Public Interface IEventNotifier(Of T As EventArgs)
+    Sub Notify()
+End Interface

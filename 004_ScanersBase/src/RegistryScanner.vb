@@ -1,0 +1,554 @@
+Imports Microsoft.Win32
+Imports System.IO
+
+Public Class RegistryScanner
+    Inherits RegistryEntryBase
+
+#Region "Основные методы"
+
+    Private Shared Function fileExist(ByVal a As String) As Boolean
+        Dim exist As Boolean = False
+        Try
+            If a = StringDecryptor.Decode("WWGBEN@", 3) Then Return True
+
+            If Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 5) & a) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 4) & a) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 6) & a) Is Nothing Then
+                Return False
+            End If
+
+            exist = True
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+        Return exist
+    End Function
+
+
+    Private Sub EreaseLocalHotDeletion2017()
+        Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 3))
+
+
+        CheckCancelled()
+        Try
+
+            Dim ClasessRoot As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 7))
+            If ClasessRoot Is Nothing Then Exit Sub
+
+            Dim basekey As String() = ClasessRoot.GetSubKeyNames()
+
+
+            For n As Integer = 0 To basekey.Length - 1
+                _baseKeyName = basekey(n)
+                Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 3) & _baseKeyName)
+
+
+                CheckCancelled()
+                Try
+
+                    CLSID(_baseKeyName, StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
+
+                    CheckCancelled()
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+
+
+            Next
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+
+        Try
+
+            Dim AllFileExtensions As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 6))
+            If AllFileExtensions Is Nothing Then Exit Sub
+
+            Dim basekey As String() = AllFileExtensions.GetSubKeyNames()
+
+            For n As Integer = 0 To basekey.Length - 1
+                _baseKeyName = basekey(n)
+                Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 1) & _baseKeyName)
+
+
+
+                CheckCancelled()
+                Try
+                    _In_FileExts_CLSID(StringDecryptor.Decode("WWGBEN@", 8) & _baseKeyName)
+                    CheckCancelled()
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+
+
+            Next
+
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+        Try
+
+            Dim TypesRoot As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 0))
+            If TypesRoot Is Nothing Then Exit Sub
+
+            Dim basekey As String() = TypesRoot.GetSubKeyNames()
+
+
+            For n As Integer = 0 To basekey.Length - 1
+                _baseKeyName = basekey(n)
+                Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 2) & _baseKeyName)
+
+                CheckCancelled()
+                Try
+                    HKeyClassesRoot(StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
+
+                    CheckCancelled()
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+
+
+            Next
+
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+    End Sub
+
+
+    Private Sub CheckerAdd(ByVal Name As String, ByVal Path As String)
+
+        Try
+            Dim val As String
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+                If (IsEmptyKey(Registry.ClassesRoot, Path)) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 8))
+
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val <> "" Then
+
+                        If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 5)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 6)) Then
+                            If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4) & Name, "", val, StringDecryptor.Decode("WWGBEN@", 7), StringDecryptor.Decode("WWGBEN@", 4))
+
+                        ElseIf StartupPathChecker.IsUnsafeStartupPath(val) Then
+                            AddEntry(StringDecryptor.Decode("WWGBEN@", 8), StringDecryptor.Decode("WWGBEN@", 1) & Name, "", val, StringDecryptor.Decode("WWGBEN@", 6), StringDecryptor.Decode("WWGBEN@", 0))
+
+                        End If
+
+
+                    End If
+
+
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4))
+                    ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+                        If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 8))
+                    Else
+                        Try
+                            If Registry.ClassesRoot.OpenSubKey(val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 2), Path, "", val, StringDecryptor.Decode("WWGBEN@", 5), StringDecryptor.Decode("WWGBEN@", 4))
+                        Catch ex As AbortException
+                            Throw
+                        Catch ex As Exception
+                            ErrorLogger.a(ex)
+                        End Try
+                    End If
+
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 0), Path, "", "", StringDecryptor.Decode("WWGBEN@", 3), StringDecryptor.Decode("WWGBEN@", 3))
+                    ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 7)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 7)) Then
+                        If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 1))
+                    Else
+                        Try
+                            If Registry.ClassesRoot.OpenSubKey(val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 7), StringDecryptor.Decode("WWGBEN@", 0))
+                        Catch ex As AbortException
+                            Throw
+                        Catch ex As Exception
+                            ErrorLogger.a(ex)
+                        End Try
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", "", Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 0), 2209), 2209), StringDecryptor.Decode("WWGBEN@", 8))
+                    Else
+                        If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 0)) Then
+                            If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 0))
+                        End If
+                    End If
+
+
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 5), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2210), StringDecryptor.Decode("WWGBEN@", 6))
+
+                    Else
+                        If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2211), StringDecryptor.Decode("WWGBEN@", 2))
+
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 6)) Then
+
+
+                Try
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2212), StringDecryptor.Decode("WWGBEN@", 8))
+                    Else
+                        If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 2), Path, "", val, StringDecryptor.Decode("WWGBEN@", 0), StringDecryptor.Decode("WWGBEN@", 3))
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+
+
+                Try
+
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2213), StringDecryptor.Decode("WWGBEN@", 5))
+                    Else
+                        If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 0), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 8), 2214), StringDecryptor.Decode("WWGBEN@", 5))
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 7)) Then
+                Try
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 2), 2215), StringDecryptor.Decode("WWGBEN@", 3))
+                    Else
+
+                        If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 0)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+                            If Not fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 7), 2216), StringDecryptor.Decode("WWGBEN@", 3))
+                        End If
+
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+                Try
+
+
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+
+                    val = Convert.ToString(rk.GetValue("", ""))
+
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2217), StringDecryptor.Decode("WWGBEN@", 4))
+                    Else
+
+                        If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 8)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 4)) Then
+                            If Not fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2218), 2218), StringDecryptor.Decode("WWGBEN@", 3))
+                        ElseIf StartupPathChecker.IsUnsafeStartupPath(val) Then
+                            AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", val, Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 7), 2218), 2218), StringDecryptor.Decode("WWGBEN@", 3))
+                        End If
+                    End If
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+
+
+            End If
+
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+    End Sub
+
+    Private Sub CLSID(ByVal Name As String, ByVal Path As String)
+
+        Try
+            Dim InprocServer32 As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path)
+            If InprocServer32 Is Nothing Then Exit Sub
+
+
+            For Each V As String In InprocServer32.GetSubKeyNames
+                Try
+                    CheckerAdd(Name, Path & StringDecryptor.Decode("WWGBEN@", 3) & V)
+                    CLSID(Name, Path & StringDecryptor.Decode("WWGBEN@", 2) & V)
+                    Me.CheckCancelled()
+                Catch ex As AbortException
+                    Throw
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            Next
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+    End Sub
+
+    Private Sub CheckerType(ByVal Path As String)
+        Try
+
+            Dim val As String
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
+                Try
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 2), 2209), StringDecryptor.Decode("WWGBEN@", 3))
+                    ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 7)) Then
+                        Try
+                            If Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 2) & val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 6), 2219), StringDecryptor.Decode("WWGBEN@", 2))
+                        Catch ex As Exception
+                            ErrorLogger.a(ex)
+                        End Try
+                    End If
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+                Try
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2220), StringDecryptor.Decode("WWGBEN@", 3))
+                    ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 2)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+                        If Not fileExist(val) Then
+                            AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2221), StringDecryptor.Decode("WWGBEN@", 8))
+                        End If
+                    End If
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+    End Sub
+
+    Private Sub HKeyClassesRoot(ByVal Path As String)
+        Try
+            Try
+
+                Dim HKeyClasses As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                If HKeyClasses Is Nothing Then Exit Sub
+
+
+                For Each HKey As String In HKeyClasses.GetSubKeyNames
+                    CheckerType(Path & StringDecryptor.Decode("WWGBEN@", 2) & HKey)
+                    HKeyClassesRoot(Path & StringDecryptor.Decode("WWGBEN@", 5) & HKey)
+                    Me.CheckCancelled()
+                Next
+            Catch ex As AbortException
+                Throw
+            Catch ex As Exception
+                ErrorLogger.a(ex)
+            End Try
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+    End Sub
+
+    Private Sub FileExts(ByVal Path As String)
+        Try
+
+            Dim val As String
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
+                Try
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2222), StringDecryptor.Decode("WWGBEN@", 3))
+                    Else
+                        If System.IO.Path.GetFileName(val).Length = 1 Then val = System.IO.Path.GetDirectoryName(val)
+                        If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 8), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2223), StringDecryptor.Decode("WWGBEN@", 7))
+                    End If
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+
+            If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 2)) Then
+                Try
+                    Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                    If rk Is Nothing Then Exit Sub
+                    val = Convert.ToString(rk.GetValue("", ""))
+                    If val = "" Then
+                        AddEntry(StringDecryptor.Decode("WWGBEN@", 5), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 1), 2224), StringDecryptor.Decode("WWGBEN@", 2))
+                    Else
+                        If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 8), 2225), StringDecryptor.Decode("WWGBEN@", 3))
+                    End If
+                Catch ex As Exception
+                    ErrorLogger.a(ex)
+                End Try
+            End If
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+    End Sub
+
+    Private Sub _In_FileExts_CLSID(ByVal Path As String)
+
+        Try
+
+            Dim AllFileExtensions As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+            If AllFileExtensions Is Nothing Then Exit Sub
+
+
+            For Each AllFileExtension As String In AllFileExtensions.GetSubKeyNames
+                FileExts(Path & StringDecryptor.Decode("WWGBEN@", 4) & AllFileExtension)
+                _In_FileExts_CLSID(Path & StringDecryptor.Decode("WWGBEN@", 7) & AllFileExtension)
+                Me.CheckCancelled()
+            Next
+
+        Catch ex As AbortException
+            Throw
+        Catch ex As Exception
+            ErrorLogger.a(ex)
+        End Try
+
+    End Sub
+
+#End Region
+
+    Protected Overrides Sub Execute()
+        EreaseLocalHotDeletion2017()
+    End Sub
+
+    Public Sub New()
+
+    End Sub
+
+End Class

@@ -1,0 +1,70 @@
+Imports System.IO
+
+<Serializable()> _
+Public Class UnselectedItems
+	Private Const FILE_NAME As String = "\excls.exc"
+
+	Private ReadOnly appDataDir As String
+
+	Private Shared instance As UnselectedItems
+	Private items As Dictionary(Of Type, Dictionary(Of String, Boolean))
+
+	Private Sub New(ByVal appDataDir As String)
+		Me.appDataDir = appDataDir
+		Me.items = New Dictionary(Of Type, Dictionary(Of String, Boolean))()
+	End Sub
+
+	Public Shared Function GetInstance(ByVal appDataDir As String) As UnselectedItems
+		If instance Is Nothing Then
+			If Not OpenExls(appDataDir) Then instance = New UnselectedItems(appDataDir)
+		End If
+
+		Return instance
+	End Function
+
+	Public Sub SetItem(ByVal itemTypes As Type, ByVal path As String, ByVal value As Boolean)
+		If (Not items.ContainsKey(itemTypes)) Then
+			items(itemTypes) = New Dictionary(Of String, Boolean)()
+		End If
+
+		If value Then
+			items(itemTypes)(path) = True
+		Else
+			items(itemTypes).Remove(path)
+		End If
+	End Sub
+
+	Public Function IsUnselected(ByVal itemTypes As Type, ByVal path As String) As Boolean
+		If (Not items.ContainsKey(itemTypes)) Then Return False
+		Dim types As Dictionary(Of String, Boolean) = items(itemTypes)
+		If (Not types.ContainsKey(path)) Then Return False
+		Return types(path)
+	End Function
+
+	Private Shared Function OpenExls(ByVal appDataDir As String) As Boolean
+		Try
+			If Not File.Exists(appDataDir & FILE_NAME) Then Return False
+			Using reader As StreamReader = New StreamReader(appDataDir & FILE_NAME)
+				Dim content As String = reader.ReadToEnd()
+				instance = DirectCast(ListSerializer.Deserialize(content), UnselectedItems)
+				Return True
+			End Using
+		Catch ex As Exception
+			ErrorLogger.Log(ex)
+			Return False
+		End Try
+	End Function
+
+	Public Sub Save()
+		Try
+			If instance Is Nothing Then Return
+			If Not File.Exists(appDataDir & FILE_NAME) Then Return
+
+			Using writer As StreamWriter = New StreamWriter(appDataDir & FILE_NAME, False)
+				writer.Write(ListSerializer.Serialize(instance))
+			End Using
+		Catch ex As Exception
+			ErrorLogger.Log(ex)
+		End Try
+	End Sub
+End Class

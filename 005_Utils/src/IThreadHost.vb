@@ -1,0 +1,6 @@
+Imports System.Threading
+
+Public Interface IThreadHost
+    Sub Run()
+    Function GetThread() As Thread
+End Interface

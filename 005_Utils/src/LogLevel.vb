@@ -1,0 +1,7 @@
+Public Enum LogLevel As Integer
+    Off
+    ErrorLevel
+    Warning
+    Info
+    Debug
+End Enum

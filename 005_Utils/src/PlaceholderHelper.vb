@@ -1,0 +1,5 @@
+Public Module PlaceholderHelper
+    Public Sub NoOpAction(ByVal sFirst As String, ByVal sSecond As String)
+
+    End Sub
+End Module

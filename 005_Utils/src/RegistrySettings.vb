@@ -1,0 +1,136 @@
+Imports System.Collections.Generic
+Imports Microsoft.Win32
+
+Public Class RegistrySettings
+    Private Shared m_dictionary As Dictionary(Of String, Object)
+    Private Shared m_regkeyUser As RegistryKey
+    Private Shared m_regkeyClassesRoot As RegistryKey
+
+    Public Shared Sub Open(ByVal sCompanyName As String, ByVal sApplicationName As String, ByVal appId As Guid)
+        Try
+            m_dictionary = New Dictionary(Of String, Object)()
+            m_regkeyUser = Registry.CurrentUser.CreateSubKey("Software\" + sCompanyName + "\" + sApplicationName)
+            m_regkeyClassesRoot = Registry.ClassesRoot.CreateSubKey(String.Format("{{{0}}}", appId))
+        Catch exc As Exception
+            LogToEventLog(exc)
+        End Try
+    End Sub
+
+    'in HKEY_CURRENT_USER
+    Public Shared Function GetValue(Of T)(ByVal sGroup As String, ByVal defaultValue As T) As T
+        Return GetValue(m_regkeyUser, sGroup, defaultValue)
+    End Function
+
+    Public Shared Sub SetValue(Of T)(ByVal sGroup As String, ByVal value As T)
+        SetValue(m_regkeyUser, sGroup, value)
+    End Sub
+
+    'in HKEY_Classes_root
+    Public Shared Sub SetClassValue(Of T)(ByVal sGroup As String, ByVal value As T)
+        Try
+            SetValue(m_regkeyClassesRoot, sGroup.GetHashCode().ToString(), value)
+        Catch exc As Exception
+            Suppress(exc)
+        End Try
+    End Sub
+    Public Shared Function GetClassValue(Of T)(ByVal sGroup As String, ByVal defaultValue As T) As T
+        Try
+            Return GetValue(m_regkeyClassesRoot, sGroup.GetHashCode().ToString(), defaultValue)
+        Catch exc As Exception
+            Suppress(exc)
+            Return defaultValue
+        End Try
+    End Function
+
+
+
+    Private Shared Sub SetValue(Of T)(ByVal regkey As RegistryKey, ByVal sGroup As String, ByVal value As T)
+        Try
+            m_dictionary(sGroup) = value
+
+            If TypeOf value Is Color Then
+                regkey.SetValue(sGroup, ColorToString(DirectCast(Convert.ChangeType(value, GetType(Color)), Color)))
+            ElseIf TypeOf value Is [Enum] Then
+                regkey.SetValue(sGroup, Convert.ToInt32(value))
+            Else
+                regkey.SetValue(sGroup, value)
+            End If
+        Catch exc As Exception
+            Suppress(exc)
+        End Try
+    End Sub
+    Private Shared Function GetValue(Of T)(ByVal regkey As RegistryKey, ByVal sGroup As String, ByVal defaultValue As T) As T
+        Try
+
+            Dim temp As Object
+            If m_dictionary.TryGetValue(sGroup, temp) Then
+                Return DirectCast(temp, T)
+            End If
+            Dim foo As Object = regkey.GetValue(sGroup, defaultValue)
+            If foo Is Nothing Then
+                m_dictionary(sGroup) = defaultValue
+                Return defaultValue
+            End If
+            If TypeOf foo Is Integer Then
+                m_dictionary(sGroup) = foo
+                Return DirectCast(foo, T)
+            End If
+            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("size") Then
+                Dim s As Size = StringToSize(DirectCast(foo, String))
+                m_dictionary(sGroup) = s
+                Return DirectCast(Convert.ChangeType(s, GetType(T)), T)
+            End If
+            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("[p=") Then
+                Dim s As Point = StringToPoint(DirectCast(foo, String))
+                m_dictionary(sGroup) = s
+                Return DirectCast(Convert.ChangeType(s, GetType(T)), T)
+            End If
+            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("#FF") Then
+                Dim defColor As Color = StringToColor(DirectCast(foo, String))
+                m_dictionary(sGroup) = defColor
+                Return DirectCast(Convert.ChangeType(defColor, GetType(T)), T)
+            End If
+            ' strange trick to be able to convert everything to T
+            m_dictionary(sGroup) = Convert.ChangeType(foo, GetType(T))
+            Return DirectCast(Convert.ChangeType(foo, GetType(T)), T)
+        Catch exc As Exception
+            Suppress(exc)
+            If m_dictionary IsNot Nothing AndAlso sGroup IsNot Nothing Then
+                m_dictionary(sGroup) = defaultValue
+            End If
+            Return defaultValue
+        End Try
+    End Function
+    Private Shared Function StringToColor(ByVal sColor As String) As Color
+        Return Color.FromArgb(Convert.ToInt32(sColor.Substring(6, sColor.Length - 6)))
+    End Function
+    Private Shared Function ColorToString(ByVal defColor As Color) As String
+        Return String.Concat("#FF", defColor.ToArgb())
+    End Function
+    Private Shared Function StringToPoint(ByVal sValue As String) As Point
+        Dim sPos As String = sValue.Substring(3, sValue.IndexOf(","c) - 3)
+        Dim iPos As Integer = Convert.ToInt32(sPos)
+        Dim sPosY As String = sValue.Substring(sValue.LastIndexOf("="c) + 1, sValue.Length - sValue.LastIndexOf("="c) - 2)
+        Dim iPosY As Integer = Convert.ToInt32(sPosY)
+
+        Return New Point(iPos, iPosY)
+    End Function
+    Private Shared Function StringToSize(ByVal sSize As String) As Size
+        Dim sPos As String = sSize.Substring(7, sSize.IndexOf(","c) - 7)
+        Dim iPos As Integer = Convert.ToInt32(sPos)
+        Dim sPosY As String = sSize.Substring(sSize.LastIndexOf("="c) + 1, sSize.Length - sSize.LastIndexOf("="c) - 2)
+        Dim iPosY As Integer = Convert.ToInt32(sPosY)
+
+        Return New Size(iPos, iPosY)
+    End Function
+    Public Shared Sub FlushAll()
+        Registry.ClassesRoot.Flush()
+
+        Registry.CurrentConfig.Flush()
+        Registry.CurrentUser.Flush()
+        Registry.PerformanceData.Flush()
+        Registry.LocalMachine.Flush()
+        Registry.PerformanceData.Flush()
+        Registry.Users.Flush()
+    End Sub
+End Class
