@@ -192,12 +192,14 @@ namespace HDDObserver.Implementation.DF {
 
 		public void ShowStatus(FragmentationDataStruct *Data) {
 			ReadData(Data, null);
+			OnShowStatus(new DefragData(Data));
 		}
 
 
 		public void ShowDebug(int Level, ItemStruct *Item, char *Message, object[] list)
 		{
 			ReadData(null, Item);
+			OnShowDebug(Level, new DefragItem(Item), new string(Message), list);
 		}
 
 		public void DrawCluster(FragmentationDataStruct *Data, ulong ClusterStart, ulong ClusterEnd, int Color) {
@@ -207,6 +209,7 @@ namespace HDDObserver.Implementation.DF {
 
 		public void ShowAnalyze(FragmentationDataStruct *Data, ItemStruct *Item) {
 			ReadData(Data, Item);
+			OnShowAnalyze(new DefragData(Data), new DefragItem(Item));
 		}
 
 		public void ShowMove(ItemStruct *Item, ulong Clusters, ulong FromLcn, ulong ToLcn, ulong FromVcn) {
