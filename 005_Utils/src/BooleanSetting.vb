@@ -2,7 +2,7 @@
 ''' Represents a tweak which can be turned on or off.
 ''' </summary>
 Public Class BooleanSetting
-    Inherits Interfaces.IBooleanTweaker
+    Implements Interfaces.IBooleanTweaker
     Public Sub New(ByVal key As String)
         Me.key = key
     End Sub
@@ -27,7 +27,7 @@ Public Class BooleanSetting
     ''' <summary>
     ''' Represents explainer of this tweak
     ''' </summary>
-    Public ReadOnly Property Description() As String
+    Public ReadOnly Property Description() As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return m_description
         End Get
@@ -35,12 +35,12 @@ Public Class BooleanSetting
     ''' <summary>
     ''' Represents diplay name of this tweak
     ''' </summary>
-    Public ReadOnly Property Title() As String
+    Public ReadOnly Property Title() As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return m_title
         End Get
     End Property
-    Public Property Value() As Boolean
+    Public Property Value() As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return RegistrySettings.GetValue(Of Boolean)(key, defaultValue)
         End Get

@@ -2,7 +2,7 @@
 ''' Represents a tweak which contains interval selecter.
 ''' </summary>
 Public Class IntervalSetting
-    Inherits Interfaces.IIntervalSelecter
+    Implements Interfaces.IIntervalSelecter
 
     Public Sub New(ByVal key As String, ByVal title As String, _
                    ByVal description As String, ByVal defaultValue As Integer, ByVal minimum As Integer, ByVal maximum As Integer, ByVal [step] As Integer)
@@ -23,17 +23,17 @@ Public Class IntervalSetting
     Private m_maximum As Integer
     Private m_step As Integer
 
-    Public ReadOnly Property Title() As String
+    Public ReadOnly Property Title() As String Implements Interfaces.IIntervalSelecter.Name
         Get
             Return m_title
         End Get
     End Property
-    Public ReadOnly Property Description() As String
+    Public ReadOnly Property Description() As String Implements Interfaces.IIntervalSelecter.Description
         Get
             Return m_description
         End Get
     End Property
-    Public Property Value() As Integer
+    Public Property Value() As Integer Implements Interfaces.IIntervalSelecter.Value
         Get
             Return RegistrySettings.GetValue(Of Integer)(key, defaultValue)
         End Get
@@ -41,17 +41,17 @@ Public Class IntervalSetting
             RegistrySettings.SetValue(Of Integer)(key, value)
         End Set
     End Property
-    Public ReadOnly Property Minimum() As Integer
+    Public ReadOnly Property Minimum() As Integer Implements Interfaces.IIntervalSelecter.MinVal
         Get
             Return m_minimum
         End Get
     End Property
-    Public ReadOnly Property Maximum() As Integer
+    Public ReadOnly Property Maximum() As Integer Implements Interfaces.IIntervalSelecter.MaxVal
         Get
             Return m_maximum
         End Get
     End Property
-    Public ReadOnly Property [Step]() As Integer
+    Public ReadOnly Property [Step]() As Integer Implements Interfaces.IIntervalSelecter.[Step]
         Get
             Return m_step
         End Get

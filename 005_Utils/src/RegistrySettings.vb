@@ -102,7 +102,7 @@ Public Class RegistrySettings
         End Try
     End Function
     Private Shared Function StringToColor(ByVal sColor As String) As Color
-        Return Color.FromArgb(Convert.ToInt32(sColor.Substring(6, sColor.Length - 6)))
+        Return Color.FromArgb(Convert.ToInt32(sColor.Substring(3, sColor.Length - 3)))
     End Function
     Private Shared Function ColorToString(ByVal defColor As Color) As String
         Return String.Concat("#FF", defColor.ToArgb())
