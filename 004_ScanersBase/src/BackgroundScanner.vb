@@ -12,11 +12,11 @@ Public MustInherit Class BackgroundScanner(Of TResult As EventArgs)
 
 	Private statusValue As String
 
-	Public Event Finished As EventHandler
+	Public Event Finished As EventHandler Implements IEventNotifier(Of TResult).Finished
 
-	Public Event ProgressChanged As EventHandler(Of TResult)
+	Public Event ProgressChanged As EventHandler(Of TResult) Implements IEventNotifier(Of TResult).ProgressChanged
 
-	Public Event StatusChanged As EventHandler
+	Public Event StatusChanged As EventHandler Implements IEventNotifier(Of TResult).StatusChanged
 
 	Protected MustOverride Sub Execute()
 
@@ -36,11 +36,11 @@ Public MustInherit Class BackgroundScanner(Of TResult As EventArgs)
 			End SyncLock
 			RaiseEvent StatusChanged(Me, EventArgs.Empty)
 		Catch ex As Exception
-			ErrorLogger.Log(ex)
+			ErrorLogger.LogToEventLog(ex)
 		End Try
 	End Sub
 
-	Public Property Status As String
+	Public Property Status As String Implements IEventNotifier(Of TResult).Status
 		Get
 			Return statusValue
 		End Get
@@ -49,7 +49,7 @@ Public MustInherit Class BackgroundScanner(Of TResult As EventArgs)
 		End Set
 	End Property
 
-	Public Sub Run(ByVal runInThread As Boolean)
+	Public Sub Run(ByVal runInThread As Boolean) Implements IEventNotifier(Of TResult).Run
 		running = True
 		If runInThread Then
 			If UseThreadPool Then
@@ -69,7 +69,7 @@ Public MustInherit Class BackgroundScanner(Of TResult As EventArgs)
 		running = False
 	End Sub
 
-	Public Property IsRunning As Boolean
+	Public Property IsRunning As Boolean Implements IEventNotifier(Of TResult).IsRunning
 		Get
 			Return running
 		End Get

@@ -24,15 +24,17 @@ Public NotInheritable Class CleanerConfig
 	Public Shared Sub Initialize()
 		Options = New CleanerOptions()
 
-		Options.ScanInternetCookies = PlatformCheck.GetBooleanValue(WbemLogs)
-		Options.ScanDumpFiles = PlatformCheck.GetBooleanValue(WindowsTemp)
-		Options.ScanWindowsTemp = PlatformCheck.GetBooleanValue(ScanForInvalidShortcuts)
-		Options.ScanEventLogs = PlatformCheck.GetBooleanValue(InternetCookies)
-		Options.ScanRecentFiles = PlatformCheck.GetBooleanValue(RecentFiles)
-		Options.ScanLocalTemp = PlatformCheck.GetBooleanValue(LocalTemp)
+		Options.ScanInternetCookies = BooleanSetting.Get(WbemLogs)
+		Options.ScanDumpFiles = BooleanSetting.Get(WindowsTemp)
+		Options.ScanWindowsTemp = BooleanSetting.Get(ScanForInvalidShortcuts)
+		Options.ScanEventLogs = BooleanSetting.Get(InternetCookies)
+		Options.ScanRecentFiles = BooleanSetting.Get(RecentFiles)
+		Options.ScanLocalTemp = BooleanSetting.Get(LocalTemp)
 
 		Options.Exclusions = New ArrayList()
-		If PlatformCheck.GetBooleanValue(ScanQuick) Then SetArrayOfStringValue()
+		Options.BadFF = New ArrayList()
+		Options.badfilebadpapki = New ArrayList()
+		If BooleanSetting.Get(ScanQuick) Then SetArrayOfStringValue()
 
 		Options.ProtectedPaths = New ArrayList()
 		SetDefaultPath()
@@ -171,6 +173,18 @@ Public NotInheritable Class CleanerConfig
 		Public ProtectedPaths As ArrayList
 		Public DeepScan As Boolean
 		Public IsInitialized As Boolean
+		Public SandBox As Boolean
+		Public bpapki As Boolean
+		Public SVchost As Boolean
+		Public papkiprovodnika As Boolean
+		Public BadShortcuts As Boolean
+		Public EmptyFiles As Boolean
+		Public DownLoadPapki As Boolean
+		Public pustiePapki As Boolean
+		Public UnusedFolders As Boolean
+		Public UnusedFiles As Boolean
+		Public BadFF As ArrayList
+		Public badfilebadpapki As ArrayList
 	End Structure
 
 End Class

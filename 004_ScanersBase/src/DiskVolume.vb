@@ -82,7 +82,7 @@ Public Class DiskVolume
 				Return _volumes.ToArray()
 			End SyncLock
 		Catch ex As Exception
-			ErrorLogger.Log(ex)
+			ErrorLogger.LogToEventLog(ex)
 			Return New DiskVolume(-1) {}
 		End Try
 	End Function

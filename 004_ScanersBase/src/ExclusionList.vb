@@ -49,14 +49,14 @@ Public Module ExclusionList
                 Using sr As New StreamReader(tf)
                     Dim ns As String = sr.ReadToEnd
 
-                    _items = CType(ListSerializer.a(ns), List(Of String))
+                    _items = CType(BinarySerializer.Deserialize(ns), List(Of String))
                 End Using
             Else
                 _items = New List(Of String)
             End If
 
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
             _items = New List(Of String)
 
         End Try
@@ -68,12 +68,12 @@ Public Module ExclusionList
     Public Sub Save(folder As String)
         Try
             If _items Is Nothing OrElse Not _needSave Then Exit Sub
-            Using sw As New StreamWriter(folder & "\"c & StringDecryptor.Decode("Øé­Û¿­j", 5), False)
-                sw.Write(ListSerializer.a(_items))
+            Using sw As New StreamWriter(folder & "\"c & StringDecryptor.Decode("Øé­Û¿­j", 2), False)
+                sw.Write(BinarySerializer.Serialize(_items))
             End Using
             _items = Nothing
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 #End Region

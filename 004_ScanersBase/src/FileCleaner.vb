@@ -168,7 +168,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
     End Sub
 
@@ -197,7 +197,7 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
 
             Next
@@ -210,7 +210,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
     End Sub
 
@@ -260,7 +260,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
     End Sub
 
@@ -317,7 +317,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
         Return CheckFolderName
     End Function
@@ -339,7 +339,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
         Return CheckFolderNameBad
     End Function
@@ -372,7 +372,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
         Return TypeShortcut
 
@@ -393,7 +393,7 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
 
             Next
@@ -401,7 +401,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
         Return False
     End Function
@@ -419,13 +419,13 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
             Next
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
 
 
@@ -443,7 +443,7 @@ Public Class FileCleaner
             Catch e As AbortException
                 Throw
             Catch e As Exception
-                ErrorLogger.ShowException(e)
+                ErrorLogger.LogToEventLog(e)
             End Try
         End If
 
@@ -461,7 +461,7 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
 
             Next
@@ -469,7 +469,7 @@ Public Class FileCleaner
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
         Return False
     End Function
@@ -507,14 +507,14 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
 
             Next
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
 
     End Sub
@@ -541,7 +541,7 @@ Public Class FileCleaner
                             Catch e As AbortException
                                 Throw
                             Catch e As Exception
-                                ErrorLogger.ShowException(e)
+                                ErrorLogger.LogToEventLog(e)
                             End Try
                             ''Эта процедура показывает только пустые папки 
                             If Not found AndAlso (CleanerConfig.Options.pustiePapki) AndAlso (CheckFolderNameBad(folder)) Then
@@ -553,7 +553,7 @@ Public Class FileCleaner
                                 Catch e As AbortException
                                     Throw
                                 Catch e As Exception
-                                    ErrorLogger.ShowException(e)
+                                    ErrorLogger.LogToEventLog(e)
                                 End Try
                             End If
                             If Not found Then
@@ -568,14 +568,14 @@ Public Class FileCleaner
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
-                    ErrorLogger.ShowException(e)
+                    ErrorLogger.LogToEventLog(e)
                 End Try
                 CheckCancelled()
             Next
         Catch e As AbortException
             Throw
         Catch e As Exception
-            ErrorLogger.ShowException(e)
+            ErrorLogger.LogToEventLog(e)
         End Try
 
     End Sub

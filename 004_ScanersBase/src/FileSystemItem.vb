@@ -34,7 +34,7 @@ Public Class FileSystemItem
         End Get
     End Property
 
-    Public Property Location As Boolean Implements Interfaces.IBooleanTweaker.Check
+    Public Property Location As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return Description
         End Get
@@ -76,7 +76,7 @@ Public Class FileSystemItem
         End Try
     End Sub
 
-    Public Property Description As Boolean
+    Public Property Description As Boolean Implements IFileItem.Checked
         Get
             Return _isChecked
         End Get
@@ -85,14 +85,14 @@ Public Class FileSystemItem
         End Set
     End Property
 
-    Public ReadOnly Property FileName As String Implements IFileItem.Description
+    Public ReadOnly Property FileName As String Implements IFileItem.Description, Interfaces.IBooleanTweaker.Name
         Get
             Dim fi As New FileInfo(_path)
             Return fi.Name
         End Get
     End Property
 
-    Public ReadOnly Property MenuOptions As String Implements IFileItem.FileName
+    Public ReadOnly Property MenuOptions As String Implements IFileItem.FileName, Interfaces.IBooleanTweaker.Description
         Get
             Return _path
         End Get
@@ -131,7 +131,7 @@ Public Class FileSystemItem
         End Get
     End Property
 
-    Public Property IsVisible As Boolean
+    Public Property IsVisible As Boolean Implements IFileItem.Selected
         Get
             Return _isVisible
         End Get
@@ -190,7 +190,7 @@ Public Class FileSystemItem
         Try
             Process.Start(StringDecryptor.Decode("ÅÙÒ´çÜ¥±Í", 0), _path)
         Catch ex As Exception
-            ErrorLogger.b(ex)
+            ErrorLogger.ReportError(ex)
         End Try
     End Sub
 
@@ -198,7 +198,7 @@ Public Class FileSystemItem
         Try
             Process.Start(StringDecryptor.Decode("§BÏÑ", 7), StringDecryptor.Decode("©j", 1) & _path)
         Catch ex As Exception
-            ErrorLogger.b(ex)
+            ErrorLogger.ReportError(ex)
         End Try
     End Sub
 

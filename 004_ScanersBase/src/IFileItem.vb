@@ -25,4 +25,8 @@ Public Interface IFileItem
 
     ReadOnly Property IsFolder As Boolean
 
+    Property Checked As Boolean
+
+    Property Selected As Boolean
+
 End Interface

@@ -50,7 +50,7 @@ Public MustInherit Class RegistryEntryBase
             Catch ex As AbortException
                 Throw
             Catch ex As Exception
-                ErrorLogger.a(ex)
+                ErrorLogger.Suppress(ex)
             End Try
 
             Return False
@@ -83,7 +83,7 @@ Public MustInherit Class RegistryEntryBase
             Catch ex As AbortException
                 Throw
             Catch ex As Exception
-                ErrorLogger.a(ex)
+                ErrorLogger.Suppress(ex)
             End Try
 
             Return False
@@ -105,7 +105,7 @@ Public MustInherit Class RegistryEntryBase
         _entryCount += 1
         If _entryCount > Finished Then ' Периодически будем обновлять базу исключений в сканере
             _entryCount = 0
-            Throw New AbortException With {.a = True}
+            Throw New AbortException With {.StoppedByUser = True}
         End If
 
         ' Сформируем строку-проверку:

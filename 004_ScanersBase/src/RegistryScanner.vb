@@ -19,7 +19,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
         Return exist
@@ -53,7 +53,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
 
 
@@ -61,7 +61,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
 
@@ -85,7 +85,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
 
 
@@ -94,7 +94,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
         Try
@@ -117,7 +117,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
 
 
@@ -126,7 +126,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
     End Sub
@@ -164,7 +164,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -187,14 +187,14 @@ Public Class RegistryScanner
                         Catch ex As AbortException
                             Throw
                         Catch ex As Exception
-                            ErrorLogger.a(ex)
+                            ErrorLogger.Suppress(ex)
                         End Try
                     End If
 
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
             If Path.ToLower.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
@@ -216,13 +216,13 @@ Public Class RegistryScanner
                         Catch ex As AbortException
                             Throw
                         Catch ex As Exception
-                            ErrorLogger.a(ex)
+                            ErrorLogger.Suppress(ex)
                         End Try
                     End If
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -248,7 +248,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -271,7 +271,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -293,7 +293,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -316,7 +316,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -339,7 +339,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -365,7 +365,7 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
 
 
@@ -374,7 +374,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
     End Sub
@@ -394,13 +394,13 @@ Public Class RegistryScanner
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             Next
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
     End Sub
@@ -421,11 +421,11 @@ Public Class RegistryScanner
                         Try
                             If Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 2) & val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 6), 2219), StringDecryptor.Decode("WWGBEN@", 2))
                         Catch ex As Exception
-                            ErrorLogger.a(ex)
+                            ErrorLogger.Suppress(ex)
                         End Try
                     End If
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -442,13 +442,13 @@ Public Class RegistryScanner
                         End If
                     End If
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -468,12 +468,12 @@ Public Class RegistryScanner
             Catch ex As AbortException
                 Throw
             Catch ex As Exception
-                ErrorLogger.a(ex)
+                ErrorLogger.Suppress(ex)
             End Try
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -494,7 +494,7 @@ Public Class RegistryScanner
                         If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 8), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2223), StringDecryptor.Decode("WWGBEN@", 7))
                     End If
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
 
@@ -509,13 +509,13 @@ Public Class RegistryScanner
                         If StartupPathChecker.IsUnsafeStartupPath(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 8), 2225), StringDecryptor.Decode("WWGBEN@", 3))
                     End If
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -536,7 +536,7 @@ Public Class RegistryScanner
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
     End Sub

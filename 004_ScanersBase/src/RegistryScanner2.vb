@@ -3,6 +3,7 @@ Imports Microsoft.VisualBasic
 
 Public Class RegistryScanner2
     Inherits RegistryEntryBase
+    Private foundAny As Boolean = True
     Private Sub CheckKey(ByVal rootKey As Microsoft.Win32.RegistryKey, ByVal keyPath As String)
         Try
             CheckCancelled()
@@ -11,7 +12,7 @@ Public Class RegistryScanner2
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
     Private Sub ScanSubKeys(ByVal rootKey As Microsoft.Win32.RegistryKey, ByVal keyPath As String)
@@ -29,13 +30,13 @@ Public Class RegistryScanner2
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             Next subKeyName
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
     Protected Overrides Sub Execute()
@@ -67,7 +68,7 @@ Public Class RegistryScanner2
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
         Try
             _rootKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(StringDecryptor.Decode("̰۽۬۰ۘۛۗۦۙۜۥۘۦۧۘۙۢۥۛۨ۹ۖۗۚۨ۴ۘۨۦۙۥۨۨۧۗۙۢ۱۾", 5))
@@ -92,7 +93,7 @@ Public Class RegistryScanner2
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 End Class

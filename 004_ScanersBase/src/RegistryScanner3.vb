@@ -3,6 +3,7 @@ Imports System.Text.RegularExpressions
 
 Public Class RegistryScanner3
     Inherits RegistryEntryBase
+    Private df As Boolean = True
 
     Private Shared Function DecodeValueName(ByVal value As String) As String
         Try
@@ -18,7 +19,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
         Return ""
     End Function
@@ -31,7 +32,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
         Return False
     End Function
@@ -101,7 +102,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
         Return ""
     End Function
@@ -114,7 +115,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -130,13 +131,13 @@ Public Class RegistryScanner3
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             Next
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -146,7 +147,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -162,13 +163,13 @@ Public Class RegistryScanner3
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
-                    ErrorLogger.a(ex)
+                    ErrorLogger.Suppress(ex)
                 End Try
             Next
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -187,7 +188,7 @@ Public Class RegistryScanner3
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.a(ex)
+                        ErrorLogger.Suppress(ex)
                         _subKeyName = ""
                     End Try
                     Try
@@ -201,14 +202,14 @@ Public Class RegistryScanner3
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.a(ex)
+                        ErrorLogger.Suppress(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -236,14 +237,14 @@ Public Class RegistryScanner3
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.a(ex)
+                        ErrorLogger.Suppress(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -280,7 +281,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
             Return
         End Try
         MyBase.SetStatus(StringDecryptor.Decode("'~i~", 2))
@@ -298,7 +299,7 @@ Public Class RegistryScanner3
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 
@@ -316,14 +317,14 @@ Public Class RegistryScanner3
                             MyBase.AddEntry(regKey.Name, keyPath, _baseKeyName, _subKeyName, Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("Tu}4", 3), 2227), 2227), 2227), StringDecryptor.Decode("SV", 2))
                         End If
                     Catch ex As Exception
-                        ErrorLogger.a(ex)
+                        ErrorLogger.Suppress(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
     End Sub
 End Class

@@ -93,7 +93,7 @@ Partial Public Class ResultsPanel(Of TResult As {EventArgs, IFileItem})
 				UpdateStatusLabel()
 			End If
 		Catch ex As Exception
-			ErrorLogger.LogError(ex)
+			ErrorLogger.LogToEventLog(ex)
 		End Try
 	End Sub
 
@@ -181,7 +181,7 @@ Partial Public Class ResultsPanel(Of TResult As {EventArgs, IFileItem})
 			If _lockHost Then HostControl.Enabled = True
 
 		Catch ex As Exception
-			ErrorLogger.Log(ex)
+			ErrorLogger.LogToEventLog(ex)
 		End Try
 	End Sub
 

@@ -35,14 +35,14 @@ Public Class StartupEntryScanner
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.Log(ex)
+                        ErrorLogger.LogToEventLog(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.Log(ex)
+            ErrorLogger.LogToEventLog(ex)
         End Try
 
         Try
@@ -70,14 +70,14 @@ Public Class StartupEntryScanner
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.Log(ex)
+                        ErrorLogger.LogToEventLog(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.Log(ex)
+            ErrorLogger.LogToEventLog(ex)
         End Try
     End Sub
 End Class

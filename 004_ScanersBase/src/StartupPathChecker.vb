@@ -52,7 +52,7 @@ Module StartupPathChecker
 
             Return s
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
         Return ""
@@ -73,7 +73,7 @@ Module StartupPathChecker
 
                     If Trim(Regex.Match(pc, _pathPattern).ToString) <> String.Empty Then Return Not PathExists(pc)
                 Catch ex As Exception
-                    ErrorLogger.a(ex, True)
+                    ErrorLogger.SuppressWithFlag(ex, True)
                 End Try
             End If
 
@@ -104,7 +104,7 @@ Module StartupPathChecker
                         Return False
                     End If
                 Catch ex As Exception
-                    ErrorLogger.a(ex, True)
+                    ErrorLogger.SuppressWithFlag(ex, True)
                 End Try
 
                 Try
@@ -145,7 +145,7 @@ Module StartupPathChecker
             If File.Exists(pc) OrElse Directory.Exists(pc) Then Return True
 
         Catch ex As Exception
-            ErrorLogger.a(ex)
+            ErrorLogger.Suppress(ex)
         End Try
 
         Return False

@@ -46,11 +46,11 @@ Public Class UnselectedItems
 			If Not File.Exists(appDataDir & FILE_NAME) Then Return False
 			Using reader As StreamReader = New StreamReader(appDataDir & FILE_NAME)
 				Dim content As String = reader.ReadToEnd()
-				instance = DirectCast(ListSerializer.Deserialize(content), UnselectedItems)
+				instance = DirectCast(BinarySerializer.Deserialize(content), UnselectedItems)
 				Return True
 			End Using
 		Catch ex As Exception
-			ErrorLogger.Log(ex)
+			ErrorLogger.LogToEventLog(ex)
 			Return False
 		End Try
 	End Function
@@ -58,13 +58,13 @@ Public Class UnselectedItems
 	Public Sub Save()
 		Try
 			If instance Is Nothing Then Return
-			If Not File.Exists(appDataDir & FILE_NAME) Then Return
+			If Not Directory.Exists(appDataDir) Then Return
 
 			Using writer As StreamWriter = New StreamWriter(appDataDir & FILE_NAME, False)
-				writer.Write(ListSerializer.Serialize(instance))
+				writer.Write(BinarySerializer.Serialize(instance))
 			End Using
 		Catch ex As Exception
-			ErrorLogger.Log(ex)
+			ErrorLogger.LogToEventLog(ex)
 		End Try
 	End Sub
 End Class

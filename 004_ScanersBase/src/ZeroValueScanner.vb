@@ -29,14 +29,14 @@ Public Class ZeroValueScanner
                     Catch ex As AbortException
                         Throw
                     Catch ex As Exception
-                        ErrorLogger.Log(ex)
+                        ErrorLogger.LogToEventLog(ex)
                     End Try
                 Next
             End If
         Catch ex As AbortException
             Throw
         Catch ex As Exception
-            ErrorLogger.Log(ex)
+            ErrorLogger.LogToEventLog(ex)
         End Try
     End Sub
 End Class

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Empties the run's own home folder and registry store (test.runsettings names them) before the
-''' first registry call, and works in a folder of its own.
+''' first registry call, and works in a new folder of its own.
 ''' </summary>
 <SetUpFixture>
 Public Class TestStore
@@ -8,10 +8,10 @@ Public Class TestStore
 
     <OneTimeSetUp>
     Public Sub UseOwnStore()
-        Dim root As String = Path.GetDirectoryName(Home)
-        If Directory.Exists(root) Then Directory.Delete(root, True)
-        Directory.CreateDirectory(Path.Combine(root, "work"))
-        Directory.CreateDirectory(Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH"))
-        Environment.CurrentDirectory = Path.Combine(root, "work")
+        For Each folder As String In {Home, Environment.GetEnvironmentVariable("MONO_REGISTRY_PATH")}
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
+            Directory.CreateDirectory(folder)
+        Next
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Home), "work-" & Guid.NewGuid().ToString("N"))).FullName
     End Sub
 End Class
