@@ -6,13 +6,13 @@ Public Class ClassesRootTweaker
     Implements IBooleanTweaker
 
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¶", 4), 2346)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return SG.Tr(StringLookup.a("¿", 2), 2347)
         End Get

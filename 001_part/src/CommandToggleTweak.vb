@@ -1,16 +1,16 @@
 Public Class CommandToggleTweak
     Implements Interfaces.IBooleanTweaker
-    Public ReadOnly Property Title As String Implements Interfaces.ITweaker.Name
+    Public ReadOnly Property Title As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("0058", 2323)
         End Get
     End Property
-    Public ReadOnly Property Description As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return "Requires explorer's restart."
         End Get
     End Property
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
 
         Set(ByVal value As Boolean)
             If value = True Then

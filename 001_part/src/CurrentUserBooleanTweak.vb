@@ -9,7 +9,7 @@ Public Class CurrentUserBooleanTweak
 #Region "description"
 
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 7), 2414, New Object() {})
         End Get
@@ -22,7 +22,7 @@ Public Class CurrentUserBooleanTweak
 #End Region
 
 #Region "Tweak"
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.CurrentUser
             Return RegistryTweakBase.RegistryFlagHelper.IsFlagSet(StringLookup.a("", 3), StringLookup.a("", 2))

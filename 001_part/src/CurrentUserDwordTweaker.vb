@@ -5,13 +5,13 @@ Imports Localizator
 Public Class CurrentUserDwordTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¶", 8), 2348)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
@@ -34,9 +34,9 @@ Public Class CurrentUserDwordTweaker
         End Get
         Set(value As Boolean)
             If value = True Then
-                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("¬", 3), StringLookup.a("¶", 8), 4, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("¬", 3), StringLookup.a("¤", 4), 4, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("«", 1), StringLookup.a("«", 1), 0, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("¬", 3), StringLookup.a("¤", 4), 0, RegistryValueKind.DWord)
 
             End If
 

@@ -7,7 +7,7 @@ Public Class CurrentUserFlagTweak2
     Implements IBooleanTweaker
 
 #Region "description"
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 7), 2411, New Object() {})
         End Get
@@ -21,7 +21,7 @@ Public Class CurrentUserFlagTweak2
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.CurrentUser
             Return RegistryTweakBase.RegistryStringHelper.IsStringValueEqual(StringLookup.a("", 7), StringLookup.a("", 8), StringLookup.a("", 5))

@@ -7,7 +7,7 @@ Public Class CurrentUserIntervalTweak
     Implements IIntervalSelecter
 
 #Region "description"
-    Public ReadOnly Property Title As String Implements IIntervalSelecter.Title
+    Public ReadOnly Property Title As String Implements IIntervalSelecter.Name
         Get
             Return SG.Tr(StringLookup.a("", 5), 2398, New Object() {})
         End Get
@@ -22,7 +22,7 @@ Public Class CurrentUserIntervalTweak
 
 #Region "Tweak"
 
-    Public Property Interval As Integer Implements IIntervalSelecter.Interval
+    Public Property Interval As Integer Implements IIntervalSelecter.Value
         Get
             RegistryTweakBase._baseKey = Registry.CurrentUser
             Dim val As String = RegistryTweakBase.RegistryTextHelper.GetTextValue(StringLookup.a("", 1), StringLookup.a("", 1))
@@ -39,19 +39,19 @@ Public Class CurrentUserIntervalTweak
 #End Region
 
 #Region "data_form"
-    Public ReadOnly Property MaximumInterval As Integer Implements IIntervalSelecter.MaximumInterval
+    Public ReadOnly Property MaximumInterval As Integer Implements IIntervalSelecter.MaxVal
         Get
             Return 21000
         End Get
     End Property
 
-    Public ReadOnly Property MinimumInterval As Integer Implements IIntervalSelecter.MinimumInterval
+    Public ReadOnly Property MinimumInterval As Integer Implements IIntervalSelecter.MinVal
         Get
             Return 1000
         End Get
     End Property
 
-    Public ReadOnly Property IntervalStep As Integer Implements IIntervalSelecter.IntervalStep
+    Public ReadOnly Property IntervalStep As Integer Implements IIntervalSelecter.Step
         Get
             Return 2000
         End Get

@@ -4,19 +4,19 @@ Public Class CurrentUserRegistryTweak
     Implements Interfaces.IBooleanTweaker
 
 
-    Public ReadOnly Property Title As String Implements Interfaces.ITweaker.Name
+    Public ReadOnly Property Title As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return "Show thumbnails"
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return ""
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
 
         Set(ByVal value As Boolean)
             If value = True Then

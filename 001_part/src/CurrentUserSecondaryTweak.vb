@@ -8,7 +8,7 @@ Public Class CurrentUserSecondaryTweak
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 0), 2416, New Object() {})
         End Get
@@ -21,7 +21,7 @@ Public Class CurrentUserSecondaryTweak
 #End Region
 
 #Region "Tweak"
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.CurrentUser
             Return RegistryTweakBase.RegistryFlagHelper.IsFlagSet(StringLookup.a("", 6), StringLookup.a("", 3))

@@ -5,13 +5,13 @@ Imports Microsoft.Win32
 Public Class CurrentUserSwitchTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¡", 2), 2350)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
@@ -24,9 +24,9 @@ Public Class CurrentUserSwitchTweaker
         Set(value As Boolean)
 
             If value = True Then
-                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("°", 1), StringLookup.a("¶", 8), 1, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("µ", 7), StringLookup.a("¶", 8), 1, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("°", 5), StringLookup.a("°", 5), 0, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.CurrentUser, StringLookup.a("µ", 7), StringLookup.a("¶", 8), 0, RegistryValueKind.DWord)
 
             End If
 

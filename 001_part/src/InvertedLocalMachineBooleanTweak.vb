@@ -7,7 +7,7 @@ Public Class InvertedLocalMachineBooleanTweak
     Implements IBooleanTweaker
 
 #Region "description"
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 4), 2400, New Object() {})
 
@@ -22,7 +22,7 @@ Public Class InvertedLocalMachineBooleanTweak
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Dim tmp As Integer = RegistryTweakBase.RegistryIntHelper.GetIntValue(StringLookup.a("", 4), StringLookup.a("", 5))

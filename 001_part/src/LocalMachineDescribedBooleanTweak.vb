@@ -8,7 +8,7 @@ Public Class LocalMachineDescribedBooleanTweak
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 0), 2401, New Object() {})
 
@@ -24,7 +24,7 @@ Public Class LocalMachineDescribedBooleanTweak
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, StringLookup.a("", 5), StringLookup.a("", 1))

@@ -9,7 +9,7 @@ Public Class LocalMachineDwordTweak
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 7), 2409, New Object() {})
         End Get
@@ -23,7 +23,7 @@ Public Class LocalMachineDwordTweak
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Dim tmp As Integer = RegistryTweakBase.RegistryIntHelper.GetIntValue(StringLookup.a("", 6), StringLookup.a("", 4))

@@ -4,19 +4,19 @@ Public Class LocalMachineFlagTweak2
     Implements Interfaces.IBooleanTweaker
 
 
-    Public ReadOnly Property Title As String Implements Interfaces.ITweaker.Name
+    Public ReadOnly Property Title As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("", 2334)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Localizator.SG.Tr("", 2335)
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
 
         Set(ByVal value As Boolean)
             If value = True Then

@@ -7,7 +7,7 @@ Public Class LocalMachineFlagTweak3
     Implements IBooleanTweaker
 
 #Region "description"
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 2), 2407, New Object() {})
         End Get
@@ -21,7 +21,7 @@ Public Class LocalMachineFlagTweak3
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, StringLookup.a("", 3), StringLookup.a("", 3))

@@ -7,7 +7,7 @@ Public Class LocalMachineIntervalTweak
     Implements IIntervalSelecter
 
 #Region "description"
-    Public ReadOnly Property Title As String Implements IIntervalSelecter.Title
+    Public ReadOnly Property Title As String Implements IIntervalSelecter.Name
         Get
             Return SG.Tr(StringLookup.a("", 0), 2399, New Object() {})
         End Get
@@ -21,7 +21,7 @@ Public Class LocalMachineIntervalTweak
 
 #Region "Tweak"
 
-    Public Property Interval As Integer Implements IIntervalSelecter.Interval
+    Public Property Interval As Integer Implements IIntervalSelecter.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Return Convert.ToInt32(RegistryTweakBase.RegistryTextHelper.GetTextValue(StringLookup.a("", 0), StringLookup.a("", 1)))
@@ -37,17 +37,17 @@ Public Class LocalMachineIntervalTweak
 
 #Region "data_form"
 
-    Public ReadOnly Property MaximumInterval As Integer Implements IIntervalSelecter.MaximumInterval
+    Public ReadOnly Property MaximumInterval As Integer Implements IIntervalSelecter.MaxVal
         Get
             Return 20000
         End Get
     End Property
-    Public ReadOnly Property MinimumInterval As Integer Implements IIntervalSelecter.MinimumInterval
+    Public ReadOnly Property MinimumInterval As Integer Implements IIntervalSelecter.MinVal
         Get
             Return 2000
         End Get
     End Property
-    Public ReadOnly Property IntervalStep As Integer Implements IIntervalSelecter.IntervalStep
+    Public ReadOnly Property IntervalStep As Integer Implements IIntervalSelecter.Step
         Get
             Return 2000
         End Get

@@ -8,7 +8,7 @@ Public Class LocalMachinePolicyTweak
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 1), 2405, New Object() {})
         End Get
@@ -23,7 +23,7 @@ Public Class LocalMachinePolicyTweak
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Return RegistryTweakBase.RegistryStringHelper.IsStringValueEqual(StringLookup.a("", 0), StringLookup.a("", 5), StringLookup.a("", 2))

@@ -8,7 +8,7 @@ Public Class LocalMachineServiceTweak
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 2), 2412, New Object() {})
         End Get
@@ -23,7 +23,7 @@ Public Class LocalMachineServiceTweak
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             RegistryTweakBase._baseKey = Registry.LocalMachine
             Return RegistryTweakBase.RegistryFlagHelper.IsFlagSet(StringLookup.a("", 6), StringLookup.a("", 5))

@@ -5,13 +5,13 @@ Imports Interfaces
 Public Class MachineDisplayTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¶", 4), 2344)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return SG.Tr(StringLookup.a("±", 3), 2345)
         End Get
@@ -31,9 +31,9 @@ Public Class MachineDisplayTweaker
         End Get
         Set(value As Boolean)
             If value = True Then
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("á", 7), StringLookup.a("¡", 1), 4, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("£", 2), StringLookup.a("´", 3), 4, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("£", 2), StringLookup.a("£", 2), 2, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("£", 2), StringLookup.a("´", 3), 2, RegistryValueKind.DWord)
             End If
         End Set
     End Property

@@ -5,13 +5,13 @@ Imports Interfaces
 Public Class MachinePolicyTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¶", 4), 2340)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return SG.Tr(StringLookup.a("¶", 4), 2341)
         End Get
@@ -31,9 +31,9 @@ Public Class MachinePolicyTweaker
         End Get
         Set(value As Boolean)
             If value = True Then
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¤", 0), StringLookup.a("¶", 4), 4, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¢", 1), StringLookup.a("¤", 0), 4, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¢", 1), StringLookup.a("¦", 8), 2, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¢", 1), StringLookup.a("¤", 0), 2, RegistryValueKind.DWord)
             End If
         End Set
     End Property

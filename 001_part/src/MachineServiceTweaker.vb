@@ -5,13 +5,13 @@ Imports Interfaces
 Public Class MachineServiceTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("µ", 6), 2342)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return SG.Tr(StringLookup.a("ì", 5), 2343)
         End Get
@@ -31,9 +31,9 @@ Public Class MachineServiceTweaker
         End Get
         Set(value As Boolean)
             If value = True Then
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("á", 7), StringLookup.a("£", 2), 4, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("£", 2), StringLookup.a("¤", 0), 4, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("ì", 5), StringLookup.a("µ", 6), 2, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("£", 2), StringLookup.a("¤", 0), 2, RegistryValueKind.DWord)
             End If
         End Set
     End Property

@@ -179,13 +179,13 @@ Public Class TimerIntervalSelector
         End Set
     End Property
 
-    Public ReadOnly Property MaxInterval As Integer Implements Interfaces.IIntervalSelecter.RightBound
+    Public ReadOnly Property MaxInterval As Integer Implements Interfaces.IIntervalSelecter.MaxVal
         Get
             Return 20000
         End Get
     End Property
 
-    Public ReadOnly Property MinInterval As Integer Implements Interfaces.IIntervalSelecter.LeftBound
+    Public ReadOnly Property MinInterval As Integer Implements Interfaces.IIntervalSelecter.MinVal
         Get
             Return 2000
         End Get

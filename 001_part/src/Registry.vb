@@ -3,18 +3,18 @@ Imports Microsoft.Win32
 Public Class PrimaryUserRegistryTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 2), 2352)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 0), StringLookup.a("", 2), 0, True)
         End Get
@@ -31,18 +31,18 @@ End Class
 Public Class UserAndMachineRegistryTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 0), 1803)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 0), StringLookup.a("", 6), 0, True)
         End Get
@@ -61,18 +61,18 @@ End Class
 Public Class UserRegistryValueTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 3), 2354)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 4), StringLookup.a("", 1), 0, True)
         End Get
@@ -89,18 +89,18 @@ End Class
 Public Class UserPolicyToggleTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 5), 2357)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 2), StringLookup.a("", 1), 0, True)
         End Get
@@ -117,18 +117,18 @@ End Class
 Public Class UserOptionToggleTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 5), 2358)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 4), StringLookup.a("", 3), 0, True)
         End Get
@@ -145,18 +145,18 @@ End Class
 Public Class MachineRegistryToggleTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 7), 2359)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.LocalMachine, StringLookup.a("", 8), StringLookup.a("", 3), 1, False)
         End Get

@@ -35,7 +35,7 @@ Public Class RegistryBackupLauncher
 		Dim fi As New IO.FileInfo(path)
 		If fi.Exists AndAlso fi.Length \ 1024 \ 1024 > 20 Then
 			System.Diagnostics.Process.Start("regedit.exe", "/l" & path)
-			Settings.Set(BackupFileTag, DateTime.Now)
+			Utils.RegistrySettings.SetValue(BackupFileTag, DateTime.Now)
 		Else
 			Throw New Exception(Localizator.SG.Tr("Reg-file was not created.", 2244))
 		End If

@@ -37,7 +37,7 @@ Public Class SystemToolLauncher
         Catch ex As Exception
             ' The message holds both the path and the arguments because in console mode the path
             ' alone does not show what was actually run.
-            ErrorLogger.SetError(New Exception(String.Format("Error on starting {0} {1} : {2}", _path, _args, ex)))
+            ErrorLogger.LogToEventLog(New Exception(String.Format("Error on starting {0} {1} : {2}", _path, _args, ex)))
         End Try
     End Sub
 

@@ -10,14 +10,14 @@ Public Class TweakFour
 		End Get
 	End Property
 
-	Public Property Enabled As Boolean Implements IBooleanTweaker.IsEnable
+	Public Property Enabled As Boolean Implements IBooleanTweaker.Value
 		Get
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
 			Return RegistryTweakBase.RegistryStringHelper.IsStringValueEqual("", "", "")
 		End Get
 		Set(ByVal value As Boolean)
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
-			RegistryTweakBase.RegistryStringHelper.SetStringValue("SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\System", "", "", value)
+			RegistryTweakBase.RegistryStringHelper.SetStringValue("", "", "", value)
 		End Set
 	End Property
 

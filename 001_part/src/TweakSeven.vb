@@ -16,7 +16,7 @@ Public Class TweakSeven
 	End Property
 
 
-	Public Property Enabled() As Boolean Implements IBooleanTweaker.IsEnable
+	Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
 		Get
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
 			Return RegistryTweakBase.RegistryFlagHelper.IsFlagSet("", "")

@@ -10,7 +10,7 @@ Public Class TweakThree
 		End Get
 	End Property
 
-	Public Property Enabled As Boolean Implements IBooleanTweaker.IsEnable
+	Public Property Enabled As Boolean Implements IBooleanTweaker.Value
 		Get
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
 			Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, "", "")

@@ -3,18 +3,18 @@ Imports Microsoft.Win32
 Public Class UserRegistryFlagTweak2
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 1), 2353)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 1), StringLookup.a("", 1), 0, True)
         End Get
@@ -31,18 +31,18 @@ End Class
 Public Class UserDwordSettingTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 8), 2355)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 3), StringLookup.a("", 0), 0, True)
         End Get
@@ -59,18 +59,18 @@ End Class
 Public Class UserRegistrySwitchTweak2
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 6), 2356)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 1), StringLookup.a("", 5), 0, True)
         End Get
@@ -87,18 +87,18 @@ End Class
 Public Class UserFeatureToggleTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 5), 2360)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 0), StringLookup.a("", 0), 0, True)
         End Get
@@ -115,18 +115,18 @@ End Class
 Public Class UserPreferenceToggleTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Label
+    Public ReadOnly Property Label As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(StringLookup.a("", 4), 2361)
         End Get
     End Property
-    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.HelpLink
+    Public ReadOnly Property HelpLink As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
             Return SystemTweakHelper.IsRegistryValueMatch(Registry.CurrentUser, StringLookup.a("", 1), StringLookup.a("", 7), 0, True)
         End Get

@@ -9,19 +9,19 @@ Public Class UserRegistryTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Double-click an item in folders", 2261)
         End Get
     End Property
 
-    Public ReadOnly Property Description() As String Implements ITweaker.Description
+    Public ReadOnly Property Description() As String Implements IBooleanTweaker.Description
         Get
             Return Localizator.SG.Tr("Menu only / double-click activates item in folders", 2262)
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Software\Microsoft\Windows\CurrentVersion\Explorer", "ShellState")
@@ -37,26 +37,26 @@ Public Class UserRegistryToggle
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Training", 2263)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Software\Microsoft\Internet Explorer\Main", "Play_Background_Sounds")
         End Get
         Set(ByVal Value As Boolean)
             _baseKey = CurrentUser
-            RegistryFlagHelper.SetFlag("Software\Microsoft\Windows\CurrentVersion\Explorer\Advanced", "LaunchTo", Value)
+            RegistryFlagHelper.SetFlag("Software\Microsoft\Internet Explorer\Main", "Play_Background_Sounds", Value)
         End Set
     End Property
 End Class
@@ -66,19 +66,19 @@ Public Class VistaOnlyRegistryTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Snap", 2264)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Control Panel\Desktop", "WindowArrangementActive")
@@ -94,19 +94,19 @@ Public Class UserRegistryOptionTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("AutoEndTasks", 2055)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Control Panel\Desktop", "AutoEndTasks")
@@ -122,19 +122,19 @@ Public Class UserRegistryFlagTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Cut moved files", 2265)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Software\Microsoft\Windows\CurrentVersion\Explorer", "ListviewAlphaSelect")
@@ -150,19 +150,19 @@ Public Class UserRegistrySwitchTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Verbose status", 2266)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Software\Microsoft\Windows\CurrentVersion\Policies\System", "VerboseStatus")
@@ -178,19 +178,19 @@ Public Class UserRegistryBoolTweak
     Inherits RegistryTweakBase
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr("Clear ""My Documents""", 2267)
         End Get
     End Property
 
-    Public ReadOnly Property Details() As String Implements ITweaker.Description
+    Public ReadOnly Property Details() As String Implements IBooleanTweaker.Description
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Property Enabled() As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled() As Boolean Implements IBooleanTweaker.Value
         Get
             _baseKey = CurrentUser
             Return RegistryFlagHelper.IsFlagSet("Software\Microsoft\Windows\CurrentVersion\Explorer", "HideMyDocuments")
@@ -208,7 +208,7 @@ Public Class FileDialogLauncher
         m_sSystemPath = sSystemPath
         m_Program = Program
     End Sub
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IProgramsLauncher.Name
         Get
             Return Localizator.SG.Tr("Found New Hardware", 2246)
         End Get
@@ -218,7 +218,7 @@ Public Class FileDialogLauncher
     Private m_Program As String
     Public Sub Launch() Implements IProgramsLauncher.Launch
         Try
-            If ConfirmationPrompt.InteractivePrompt("1025") <> Windows.Forms.DialogResult.Yes Then Exit Sub
+            If Utils.MessageDialogs.ShowQuestion("1025") <> Windows.Forms.DialogResult.Yes Then Exit Sub
             Dim ofdExe As Windows.Forms.OpenFileDialog = New Windows.Forms.OpenFileDialog
             ofdExe.CheckFileExists = True
             ofdExe.Filter = String.Format(Localizator.SG.Tr("Programs (*.exe)|*.exe|*.*|*.*", 2247), m_Program)
@@ -234,7 +234,7 @@ Public Class FileDialogLauncher
         End Try
     End Sub
 
-    Public ReadOnly Property Description() As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description() As String Implements Interfaces.IProgramsLauncher.Description
         Get
             Return Localizator.SG.Tr("Specifies paths to search for a driver when a piece of hardware is added and Windows XP cannot locate a driver", 2250)
         End Get
@@ -253,7 +253,7 @@ Public Class SystemRestorePointLauncher
 
     Private ReadOnly m_PointName As String
 
-    Public ReadOnly Property Caption() As String Implements ITweaker.Name
+    Public ReadOnly Property Caption() As String Implements IProgramsLauncher.Name
         Get
             Return Localizator.SG.Tr("Create restore point", 2269)
         End Get
@@ -270,12 +270,10 @@ Public Class SystemRestorePointLauncher
 
         If res <> "0001" Then _
           Throw New ApplicationException(Localizator.SG.Tr("Failed to create a new system restore point.", 2271))
-        Using tk As New _TweaksKey
-            tk.SetSoftwareDATE(RestorePointKey, DateTime.Now)
-        End Using
+        Utils.RegistrySettings.SetValue(RestorePointKey, DateTime.Now)
     End Sub
 
-    Public ReadOnly Property Description() As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description() As String Implements Interfaces.IProgramsLauncher.Description
         Get
             Return "SystemRestore"
         End Get

@@ -4,19 +4,19 @@ Imports Microsoft.Win32
 Public Class VistaLocalMachineStateTweak
     Implements Interfaces.IBooleanTweaker
 
-    Public ReadOnly Property Title As String Implements Interfaces.ITweaker.Name
+    Public ReadOnly Property Title As String Implements Interfaces.IBooleanTweaker.Name
         Get
             Return Localizator.SG.Tr(Localizator.SG.Tr("0307", 2333), 2333)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements Interfaces.ITweaker.Description
+    Public ReadOnly Property Description As String Implements Interfaces.IBooleanTweaker.Description
         Get
             Return Localizator.SG.Tr(Localizator.SG.Tr("0307", 2333), 2333)
         End Get
     End Property
 
-    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements Interfaces.IBooleanTweaker.Value
 
         Set(ByVal value As Boolean)
             If value Then

@@ -6,13 +6,13 @@ Imports Interfaces
 Public Class VistaOnlyMachineTweaker
     Implements IBooleanTweaker
 
-    Public ReadOnly Property Name As String Implements ITweaker.DisplayName
+    Public ReadOnly Property Name As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("¦", 8), 2338)
         End Get
     End Property
 
-    Public ReadOnly Property Description As String Implements ITweaker.Details
+    Public ReadOnly Property Description As String Implements IBooleanTweaker.Description
         Get
             Return SG.Tr(StringLookup.a("¶", 4), 2339)
         End Get
@@ -34,7 +34,7 @@ Public Class VistaOnlyMachineTweaker
             If value = True Then
                 SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¡", 8), StringLookup.a("¹", 4), 4, RegistryValueKind.DWord)
             Else
-                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¹", 4), StringLookup.a("¹", 4), 2, RegistryValueKind.DWord)
+                SystemTweakHelper.SetRegistryValue(Registry.LocalMachine, StringLookup.a("¡", 8), StringLookup.a("¹", 4), 2, RegistryValueKind.DWord)
             End If
         End Set
     End Property

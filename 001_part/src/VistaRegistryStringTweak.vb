@@ -7,7 +7,7 @@ Imports Localizator
 
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 8), 2420, New Object() {})
         End Get
@@ -21,7 +21,7 @@ Imports Localizator
 #End Region
 
 #Region "Tweak"
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             Using _regkey As RegistryKey = Registry.LocalMachine.CreateSubKey(StringLookup.a("", 4))
                 Dim regValue As Object = _regkey.GetValue(StringLookup.a("", 3))

@@ -6,7 +6,7 @@ Imports Localizator
     Implements IBooleanTweaker
 #Region "description"
 
-    Public ReadOnly Property Title As String Implements IBooleanTweaker.Title
+    Public ReadOnly Property Title As String Implements IBooleanTweaker.Name
         Get
             Return SG.Tr(StringLookup.a("", 8), 2418, New Object() {})
         End Get
@@ -20,7 +20,7 @@ Imports Localizator
 
 #Region "Tweak"
 
-    Public Property Enabled As Boolean Implements IBooleanTweaker.Enabled
+    Public Property Enabled As Boolean Implements IBooleanTweaker.Value
         Get
             Using _reg As RegistryKey = Registry.LocalMachine.CreateSubKey(StringLookup.a("", 8))
                 Return String.Equals(_reg.GetValue(StringLookup.a("", 6), StringLookup.a("", 5)).ToString, StringLookup.a("", 4))

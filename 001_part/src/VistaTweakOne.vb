@@ -17,7 +17,7 @@ Public Class VistaTweakOne
 		End Get
 	End Property
 
-	Public Property Enabled As Boolean Implements IBooleanTweaker.IsEnable
+	Public Property Enabled As Boolean Implements IBooleanTweaker.Value
 		Get
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
 			Return RegistryTweakBase.RegistryFlagHelper.IsZeroValueMatch(True, "", "")
@@ -25,7 +25,7 @@ Public Class VistaTweakOne
 
 		Set(ByVal value As Boolean)
 			RegistryTweakBase._baseKey = Microsoft.Win32.Registry.CurrentUser
-			RegistryTweakBase.RegistryFlagHelper.SetZeroFlag(True, "Software\Microsoft\Windows\CurrentVersion\UnreadMail\LogonUI", "", value)
+			RegistryTweakBase.RegistryFlagHelper.SetZeroFlag(True, "", "", value)
 		End Set
 	End Property
 End Class

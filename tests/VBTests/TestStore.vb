@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Empties the run's own home folder and registry store (test.runsettings names them) before the
-''' first registry call, and works in a new folder of its own.
+''' first registry call, puts the Windows programs' stand-ins first on PATH, and works in a new
+''' folder of its own.
 ''' </summary>
 <SetUpFixture>
 Public Class TestStore
@@ -12,6 +13,8 @@ Public Class TestStore
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
             Directory.CreateDirectory(folder)
         Next
+        Dim stubs As String = Path.GetFullPath(Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", "..", "..", "..", "stubs", "bin"))
+        Environment.SetEnvironmentVariable("PATH", stubs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Home), "work-" & Guid.NewGuid().ToString("N"))).FullName
     End Sub
 End Class

@@ -62,6 +62,7 @@ Public Class NoticeTests
                                          requests.Add(context.Request.Url.AbsolutePath)
                                      End SyncLock
                                      Dim body As Byte() = Text.Encoding.ASCII.GetBytes(feed)
+                                     context.Response.KeepAlive = False
                                      context.Response.ContentLength64 = body.Length
                                      context.Response.OutputStream.Write(body, 0, body.Length)
                                      context.Response.Close()
