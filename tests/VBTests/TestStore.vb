@@ -17,4 +17,16 @@ Public Class TestStore
         Environment.SetEnvironmentVariable("PATH", stubs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(Home), "work-" & Guid.NewGuid().ToString("N"))).FullName
     End Sub
+
+    ' Empties the machine's, the user's and the classes' roots of the run's store.
+    Public Shared Sub EmptyRegistry()
+        For Each root As RegistryKey In {Registry.LocalMachine, Registry.CurrentUser, Registry.ClassesRoot}
+            For Each name As String In root.GetValueNames()
+                root.DeleteValue(name)
+            Next
+            For Each name As String In root.GetSubKeyNames()
+                root.DeleteSubKeyTree(name)
+            Next
+        Next
+    End Sub
 End Class

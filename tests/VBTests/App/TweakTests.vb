@@ -28,20 +28,9 @@ Public Class TweakTests
         Next
     End Function
 
-    Private Shared Sub EmptyStore()
-        For Each root As RegistryKey In {Registry.LocalMachine, Registry.CurrentUser, Registry.ClassesRoot}
-            For Each name As String In root.GetValueNames()
-                root.DeleteValue(name)
-            Next
-            For Each name As String In root.GetSubKeyNames()
-                root.DeleteSubKeyTree(name)
-            Next
-        Next
-    End Sub
-
     <TestCaseSource(NameOf(BooleanTweaks))>
     Public Sub BooleanTweakReadsBackWhatItSet(ByVal tweakType As Type)
-        EmptyStore()
+        TestStore.EmptyRegistry()
         Dim tweak As IBooleanTweaker = DirectCast(Activator.CreateInstance(tweakType), IBooleanTweaker)
         Dim expected As Boolean() = If(Unlike.ContainsKey(tweakType.Name), Unlike(tweakType.Name), {True, False})
         tweak.Value = True
@@ -52,7 +41,7 @@ Public Class TweakTests
 
     <TestCaseSource(NameOf(IntervalTweaks))>
     Public Sub IntervalTweakStartsFromItsDefaultAndKeepsAValue(ByVal tweakType As Type)
-        EmptyStore()
+        TestStore.EmptyRegistry()
         Dim tweak As IIntervalSelecter = DirectCast(Activator.CreateInstance(tweakType), IIntervalSelecter)
         If tweakType Is GetType(LocalMachineIntervalTweak) Then
             Assert.Throws(Of FormatException)(Function() tweak.Value) ' it has no default: the empty text is no number
@@ -81,7 +70,7 @@ Public Class TweakTests
 
     <Test>
     Public Sub ClassesRootTweakerMovesItsKeys()
-        EmptyStore()
+        TestStore.EmptyRegistry()
         Dim first As String = StringLookup.a("´", 7), second As String = StringLookup.a("±", 5)
         Registry.ClassesRoot.CreateSubKey(first & "\shell").SetValue("", "open")
         Registry.ClassesRoot.CreateSubKey(second).SetValue("Kind", 3)
@@ -101,7 +90,7 @@ Public Class TweakTests
 
     <Test>
     Public Sub RegistryHelpersLeaveTheRootAndMissingKeysAlone()
-        EmptyStore()
+        TestStore.EmptyRegistry()
         Registry.CurrentUser.CreateSubKey("Software\Kept").SetValue("a", 1)
         SystemTweakHelper.DeleteRegistryKey(Registry.CurrentUser, "")
         SystemTweakHelper.DeleteRegistryKey(Registry.CurrentUser, "Software\Missing")

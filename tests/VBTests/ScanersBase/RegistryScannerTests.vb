@@ -37,14 +37,7 @@ Public Class RegistryScannerTests
     <SetUp>
     Public Sub CleanStore()
         ResetExclusions()
-        For Each root As RegistryKey In {Registry.LocalMachine, Registry.ClassesRoot, Registry.CurrentUser}
-            For Each name As String In root.GetValueNames()
-                root.DeleteValue(name)
-            Next
-            For Each name As String In root.GetSubKeyNames()
-                root.DeleteSubKeyTree(name)
-            Next
-        Next
+        TestStore.EmptyRegistry()
     End Sub
 
     <Test>
