@@ -22,7 +22,7 @@ Namespace System.Management
         Public ReadOnly Property Properties(ByVal propertyName As String) As PropertyData
             Get
                 If Not m_values.ContainsKey(propertyName) Then
-                    Throw New ManagementException("Not found: " & propertyName)
+                    Throw New ArgumentException("Not found: " & propertyName)
                 End If
                 Return New PropertyData(m_values(propertyName))
             End Get
@@ -34,14 +34,6 @@ Namespace System.Management
 
         Friend Sub New(ByVal value As Object)
             Me.Value = value
-        End Sub
-    End Class
-
-    Public Class ManagementException
-        Inherits Exception
-
-        Public Sub New(ByVal message As String)
-            MyBase.New(message)
         End Sub
     End Class
 
@@ -60,7 +52,7 @@ Namespace System.Management
                 Case "win32_processor"
                     result.Add(New ManagementBaseObject("processorID", ReadProcessorId()))
                 Case Else
-                    Throw New ManagementException("Invalid class: " & className)
+                    Throw New ArgumentException("Invalid class: " & className)
             End Select
             Return result
         End Function
