@@ -1,6 +1,6 @@
 ' Stand-in for the System.Management (WMI) members the parts call; the framework's own throws
 ' NotImplementedException under Mono. It answers the two classes the code asks for from this
-' machine: Win32_LogicalDisk from System.IO.DriveInfo, win32_processor from /proc/cpuinfo.
+' machine: Win32_LogicalDisk from System.IO.DriveInfo, win32_processor from /proc/cpuinfo (x86 or Arm).
 Imports System.IO
 
 Namespace System.Management
@@ -68,6 +68,11 @@ Namespace System.Management
                 Dim colon As Integer = line.IndexOf(":"c)
                 If colon > 0 Then info(line.Substring(0, colon).Trim()) = line.Substring(colon + 1).Trim()
             Next
+            ' Arm lists no x86 fields: there the ID is its main ID register (MIDR_EL1) rebuilt from the
+            ' fields listed; its architecture field reads F (features by the ID scheme) on these cores.
+            If Not info.ContainsKey("flags") Then
+                Return (Convert.ToInt64(info("CPU implementer"), 16) << 24 Or Convert.ToInt64(info("CPU variant"), 16) << 20 Or &HF0000L Or Convert.ToInt64(info("CPU part"), 16) << 4 Or Long.Parse(info("CPU revision"))).ToString("X16")
+            End If
             Dim flags As New List(Of String)(info("flags").Split(" "c))
             Dim edx As UInteger = 0
             For bit As Integer = 0 To EdxFlags.Length - 1
