@@ -22,15 +22,14 @@ namespace Interfaces
         }
 
         /// <summary>
-        /// With onXP true, any marked type counts as disabled; otherwise only when IsOnVista is
+        /// With onXP true, any type marked Vista-only counts as disabled; otherwise only when IsOnVista is
         /// false.
         /// </summary>
         public static bool IsDisabled(object obj, bool onXP)
         {
             var type = obj.GetType();
-            // Only the presence of the attribute is checked; the VistaOnly field value is never
-            // read here.
-            var vistaOnly = Attribute.GetCustomAttribute(type, typeof (VistaOnlyAttribute)) != null;
+            var attribute = (VistaOnlyAttribute) Attribute.GetCustomAttribute(type, typeof (VistaOnlyAttribute));
+            var vistaOnly = attribute != null && attribute.VistaOnly;
             if (onXP)
                 return vistaOnly;
             return vistaOnly && !IsOnVista;
@@ -41,8 +40,8 @@ namespace Interfaces
             if (IsOnVista)
                 return false;
             var type = obj.GetType();
-            var vistaOnly = Attribute.GetCustomAttribute(type, typeof (VistaOnlyAttribute)) != null;
-            return vistaOnly;
+            var attribute = (VistaOnlyAttribute) Attribute.GetCustomAttribute(type, typeof (VistaOnlyAttribute));
+            return attribute != null && attribute.VistaOnly;
         }
     }
 }
