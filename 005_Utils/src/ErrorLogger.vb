@@ -60,6 +60,7 @@ Public Module ErrorLogger
             If (MessageBox.Show(sInfo, m_ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.Yes) Then
                 reportDlg.ShowDialog()
             End If
+            reportDlg.Dispose()
         Catch
         End Try
     End Sub

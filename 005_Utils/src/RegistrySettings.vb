@@ -50,6 +50,10 @@ Public Class RegistrySettings
 
             If TypeOf value Is Color Then
                 regkey.SetValue(sGroup, ColorToString(DirectCast(Convert.ChangeType(value, GetType(Color)), Color)))
+            ElseIf TypeOf value Is Size Then
+                regkey.SetValue(sGroup, SizeToString(DirectCast(Convert.ChangeType(value, GetType(Size)), Size)))
+            ElseIf TypeOf value Is Point Then
+                regkey.SetValue(sGroup, PointToString(DirectCast(Convert.ChangeType(value, GetType(Point)), Point)))
             ElseIf TypeOf value Is [Enum] Then
                 regkey.SetValue(sGroup, Convert.ToInt32(value))
             Else
@@ -106,6 +110,12 @@ Public Class RegistrySettings
     End Function
     Private Shared Function ColorToString(ByVal defColor As Color) As String
         Return String.Concat("#FF", defColor.ToArgb())
+    End Function
+    Private Shared Function PointToString(ByVal pos As Point) As String
+        Return String.Format("[p={0},y={1}]", pos.X, pos.Y)
+    End Function
+    Private Shared Function SizeToString(ByVal size As Size) As String
+        Return String.Format("size[w={0},h={1}]", size.Width, size.Height)
     End Function
     Private Shared Function StringToPoint(ByVal sValue As String) As Point
         Dim sPos As String = sValue.Substring(3, sValue.IndexOf(","c) - 3)

@@ -48,7 +48,9 @@ Public Module ResourceImages
             End If
             Dim resStream As Stream = oAssembly.GetManifestResourceStream(sFullName)
             If resStream IsNot Nothing Then
-                picture = New Bitmap(resStream)
+                Using original As New Bitmap(resStream)
+                    picture = New Bitmap(original)
+                End Using
                 resStream.Close()
                 m_DictPics(sFullName) = picture
                 Return picture
@@ -68,7 +70,9 @@ Public Module ResourceImages
 
             Dim resStream As Stream = oAssembly.GetManifestResourceStream(name)
             If resStream IsNot Nothing Then
-                picture = New Bitmap(resStream)
+                Using original As New Bitmap(resStream)
+                    picture = New Bitmap(original)
+                End Using
                 resStream.Close()
                 m_DictPics(name) = picture
                 Return picture

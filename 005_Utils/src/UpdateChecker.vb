@@ -59,8 +59,8 @@ Public Class UpdateChecker
 
                             'version
                             If curNode("version") IsNot Nothing Then
-                                Dim iVersion As Integer = Integer.Parse(curNode("versionvsonlychecked").InnerText, oldculture)
-                                Dim sVersionType As String = curNode("versionvs").InnerText
+                                Dim iVersion As Integer = Integer.Parse(curNode("version").InnerText, oldculture)
+                                Dim sVersionType As String = If(curNode("versionvs") Is Nothing, "single", curNode("versionvs").InnerText)
                                 If (sVersionType = "single") AndAlso (iVersion <> _currentVersion) OrElse _
                                     ((sVersionType = "<") AndAlso (_currentVersion >= iVersion)) OrElse _
                                     ((sVersionType = ">") AndAlso (_currentVersion <= iVersion)) Then

@@ -22,7 +22,7 @@ Public Class WindowsVersionDetector
                     Case 0
                         Return "Windows 95"
                     Case 10
-                        If os.Version.Revision.ToString() = "2222A" Then
+                        If os.Version.Build = 2222 Then
                             Return "Windows 98 Second Edition"
                         Else
                             Return "Windows 98"
@@ -48,6 +48,7 @@ Public Class WindowsVersionDetector
                     Case 6
                         Select Case os.Version.Minor
                             Case 0
+                                If CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\ProductOptions", "ProductType", "WinNT")) <> "WinNT" Then Return "Windows Server 2008"
                                 Return "Windows Vista"
                             Case 1
                                 Return "Windows 7"

@@ -10,12 +10,16 @@ Public Class RegistrySettingsTests
         RegistrySettings.SetValue("count", 42)
         RegistrySettings.SetValue("tint", Color.FromArgb(255, 10, 20, 30))
         RegistrySettings.SetClassValue("channel", "beta")
+        RegistrySettings.SetValue("window", New Size(640, 480))
+        RegistrySettings.SetValue("origin", New Point(-30, 40))
 
         RegistrySettings.Open("Tests", "RoundTrip", appId) ' a new cache: what follows is read from the store
         Assert.IsTrue(RegistrySettings.GetValue("flag", False))
         Assert.AreEqual(42, RegistrySettings.GetValue("count", 0))
         Assert.AreEqual(Color.FromArgb(255, 10, 20, 30).ToArgb(), RegistrySettings.GetValue("tint", Color.Empty).ToArgb())
         Assert.AreEqual("beta", RegistrySettings.GetClassValue("channel", ""))
+        Assert.AreEqual(New Size(640, 480), RegistrySettings.GetValue("window", Size.Empty))
+        Assert.AreEqual(New Point(-30, 40), RegistrySettings.GetValue("origin", Point.Empty))
         Assert.AreEqual(7, RegistrySettings.GetValue("missing", 7))
         Assert.AreEqual("none", RegistrySettings.GetClassValue("missing", "none"))
     End Sub
