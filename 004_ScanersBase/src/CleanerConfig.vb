@@ -24,10 +24,10 @@ Public NotInheritable Class CleanerConfig
 	Public Shared Sub Initialize()
 		Options = New CleanerOptions()
 
-		Options.ScanInternetCookies = BooleanSetting.Get(WbemLogs)
-		Options.ScanDumpFiles = BooleanSetting.Get(WindowsTemp)
-		Options.ScanWindowsTemp = BooleanSetting.Get(ScanForInvalidShortcuts)
-		Options.ScanEventLogs = BooleanSetting.Get(InternetCookies)
+		Options.ScanInternetCookies = BooleanSetting.Get(InternetCookies)
+		Options.ScanDumpFiles = BooleanSetting.Get(DumpFiles)
+		Options.ScanWindowsTemp = BooleanSetting.Get(WindowsTemp)
+		Options.ScanEventLogs = BooleanSetting.Get(WbemLogs)
 		Options.ScanRecentFiles = BooleanSetting.Get(RecentFiles)
 		Options.ScanLocalTemp = BooleanSetting.Get(LocalTemp)
 
@@ -119,13 +119,13 @@ Public NotInheritable Class CleanerConfig
 
 		Public Shared Function IsSystemDirectory(ByVal fullPath As String) As Boolean
 			_dir = New DirectoryInfo(fullPath)
-			If (InStr(_dir.Attributes.ToString(), "ReadOnly", CompareMethod.Text) = 0) Then Return False
+			If (InStr(_dir.Attributes.ToString(), "System", CompareMethod.Text) = 0) Then Return False
 
 			Return True
 		End Function
 
 		Public Shared Function IsHiddenFile(ByVal fullPath As String) As Boolean
-			If InStr(File.GetAttributes(fullPath).ToString(), "system", CompareMethod.Text) = 0 Then Return False
+			If InStr(File.GetAttributes(fullPath).ToString(), "Hidden", CompareMethod.Text) = 0 Then Return False
 
 			Return True
 		End Function

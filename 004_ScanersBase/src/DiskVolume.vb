@@ -88,6 +88,6 @@ Public Class DiskVolume
 	End Function
 
 	Public Overrides Function ToString() As String
-		Return String.Format(SG.Tr("{0} size:{1}", 2184), _label, _details)
+		Return String.Format(SG.Tr("{0} size:{1}", 2184), Label, SizeText)
 	End Function
 End Class

@@ -204,7 +204,13 @@ Public Class FileCleaner
             '' Ищет разные папки
             Dim dirinff() As DirectoryInfo = Inf.GetDirectories()
             For Each dirinfo As DirectoryInfo In dirinff
-                Me.Checkpath(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
+                Try
+                    Me.Checkpath(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
+                Catch e As AbortException
+                    Throw
+                Catch e As Exception
+                    ErrorLogger.LogToEventLog(e)
+                End Try
             Next
 
         Catch e As AbortException
@@ -489,8 +495,8 @@ Public Class FileCleaner
                             If ext IsNot Nothing Then
                                 Checkpath(fileName, ext.ToUpper.Remove(0, 1) & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2202, New Object() {}), CleanerConfig.PathInspector.GetFileSize(fileName))
                             End If
-                        ElseIf CleanerConfig.Options.BadShortcuts = True Then
-                            If TypeShortcut(fileName) Then Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
+                        ElseIf CleanerConfig.Options.BadShortcuts = True AndAlso TypeShortcut(fileName) Then
+                            Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
                         Else
                             If CleanerConfig.Options.EmptyFiles = True Then
                                 If Math.Abs(CDbl(CleanerConfig.PathInspector.GetFileSize(fileName)) - 0) < 0.01 _

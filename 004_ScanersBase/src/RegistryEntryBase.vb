@@ -65,7 +65,7 @@ Public MustInherit Class RegistryEntryBase
     ''' <param name="tkeys">Раздел подключа для проверки</param>
     Protected Function IsEmptyKeyStrict(reg As RegistryKey, tkeys As String) As Boolean
         SyncLock GetType(RegistryEntryBase)
-            Dim tkey As RegistryKey
+            Dim tkey As RegistryKey = Nothing
 
             Try
                 ' Запросим ключы-тразметки
@@ -84,6 +84,8 @@ Public MustInherit Class RegistryEntryBase
                 Throw
             Catch ex As Exception
                 ErrorLogger.Suppress(ex)
+            Finally
+                If tkey IsNot Nothing Then tkey.Close()
             End Try
 
             Return False

@@ -147,6 +147,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val <> "" Then
 
                         If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 5)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 6)) Then
@@ -177,6 +178,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
@@ -205,6 +207,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 0), Path, "", "", StringDecryptor.Decode("WWGBEN@", 3), StringDecryptor.Decode("WWGBEN@", 3))
@@ -234,6 +237,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
 
                     If val = "" Then
@@ -260,6 +264,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 5), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2210), StringDecryptor.Decode("WWGBEN@", 6))
@@ -284,6 +289,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2212), StringDecryptor.Decode("WWGBEN@", 8))
@@ -307,6 +313,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2213), StringDecryptor.Decode("WWGBEN@", 5))
@@ -326,6 +333,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 2), 2215), StringDecryptor.Decode("WWGBEN@", 3))
@@ -351,6 +359,7 @@ Public Class RegistryScanner
                     If rk Is Nothing Then Exit Sub
 
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
 
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2217), StringDecryptor.Decode("WWGBEN@", 4))
@@ -397,6 +406,7 @@ Public Class RegistryScanner
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
+            InprocServer32.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -415,6 +425,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 2), 2209), StringDecryptor.Decode("WWGBEN@", 3))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 7)) Then
@@ -434,6 +445,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2220), StringDecryptor.Decode("WWGBEN@", 3))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 2)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
@@ -465,6 +477,7 @@ Public Class RegistryScanner
                     HKeyClassesRoot(Path & StringDecryptor.Decode("WWGBEN@", 5) & HKey)
                     Me.CheckCancelled()
                 Next
+                HKeyClasses.Close()
             Catch ex As AbortException
                 Throw
             Catch ex As Exception
@@ -487,6 +500,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2222), StringDecryptor.Decode("WWGBEN@", 3))
                     Else
@@ -503,6 +517,7 @@ Public Class RegistryScanner
                     Dim rk As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
                     If rk Is Nothing Then Exit Sub
                     val = Convert.ToString(rk.GetValue("", ""))
+                    rk.Close()
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 5), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 1), 2224), StringDecryptor.Decode("WWGBEN@", 2))
                     Else
@@ -532,6 +547,7 @@ Public Class RegistryScanner
                 _In_FileExts_CLSID(Path & StringDecryptor.Decode("WWGBEN@", 7) & AllFileExtension)
                 Me.CheckCancelled()
             Next
+            AllFileExtensions.Close()
 
         Catch ex As AbortException
             Throw

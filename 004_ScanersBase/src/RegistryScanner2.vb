@@ -33,6 +33,7 @@ Public Class RegistryScanner2
                     ErrorLogger.Suppress(ex)
                 End Try
             Next subKeyName
+            subKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -47,7 +48,7 @@ Public Class RegistryScanner2
         CheckCancelled()
         Try
             _rootKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(StringDecryptor.Decode("ۥ۾ۦۦ۴۳۽۳ۘۘ۽۶۳۳۪۱ۛۘۦۦ۪ۘۨۢۚۘۜۢۘۘۡ۱۾", 0))
-            If _rootKey Is Nothing Then Exit Sub
+            If _rootKey Is Nothing Then Exit Try
             Dim names As String()
             names = _rootKey.GetSubKeyNames
             Dim i As Integer = 0
@@ -65,6 +66,7 @@ Public Class RegistryScanner2
                 End If
                 i += 1
             Loop
+            _rootKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -90,6 +92,7 @@ Public Class RegistryScanner2
                 End If
                 i += 1
             Loop
+            _rootKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception

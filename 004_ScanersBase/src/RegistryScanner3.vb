@@ -134,6 +134,7 @@ Public Class RegistryScanner3
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
+            fRKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -166,6 +167,7 @@ Public Class RegistryScanner3
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
+            fRKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -205,6 +207,7 @@ Public Class RegistryScanner3
                         ErrorLogger.Suppress(ex)
                     End Try
                 Next
+                _rootKey.Close()
             End If
         Catch ex As AbortException
             Throw
@@ -240,6 +243,7 @@ Public Class RegistryScanner3
                         ErrorLogger.Suppress(ex)
                     End Try
                 Next
+                subKey.Close()
             End If
         Catch ex As AbortException
             Throw
@@ -320,6 +324,7 @@ Public Class RegistryScanner3
                         ErrorLogger.Suppress(ex)
                     End Try
                 Next
+                _rootKey.Close()
             End If
         Catch ex As AbortException
             Throw

@@ -112,7 +112,7 @@ Partial Public Class ResultsPanel(Of TResult As {EventArgs, IFileItem})
 
 	Private Sub Scanner_Stopped(ByVal sender As Object, ByVal e As EventArgs)
 		isAdded = False
-		ScanCompletedEvent.Invoke(Me, Nothing)
+		RaiseEvent ScanCompleted(Me, Nothing)
 	End Sub
 
 	Private Sub RemoveItem(ByVal sender As Object, ByVal item As TResult)
@@ -146,7 +146,7 @@ Partial Public Class ResultsPanel(Of TResult As {EventArgs, IFileItem})
 	End Sub
 
 	Private Sub Scanner_Finished(ByVal sender As Object, ByVal e As EventArgs)
-		ScanCompletedEvent.Invoke(Me, e)
+		RaiseEvent ScanCompleted(Me, e)
 	End Sub
 
 	Private Sub Scanner_ItemFound(ByVal sender As Object, ByVal item As TResult)

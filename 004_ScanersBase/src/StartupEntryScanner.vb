@@ -38,6 +38,7 @@ Public Class StartupEntryScanner
                         ErrorLogger.LogToEventLog(ex)
                     End Try
                 Next
+                _rootKey.Close()
             End If
         Catch ex As AbortException
             Throw
@@ -73,6 +74,7 @@ Public Class StartupEntryScanner
                         ErrorLogger.LogToEventLog(ex)
                     End Try
                 Next
+                _rootKey.Close()
             End If
         Catch ex As AbortException
             Throw

@@ -102,8 +102,11 @@ Public Class DiskAndConfigTests
     Public Sub ConfigStartsFromTheStoredSettings()
         Utils.RegistrySettings.Open("Tests", "Cleaner", Guid.NewGuid())
         Utils.RegistrySettings.SetValue(CleanerConfig.LocalTemp, False)
+        Utils.RegistrySettings.SetValue(CleanerConfig.WbemLogs, False)
+        Utils.RegistrySettings.SetValue(CleanerConfig.WindowsTemp, False)
         CleanerConfig.Initialize()
         Assert.IsFalse(CleanerConfig.Options.ScanLocalTemp)
+        Assert.AreEqual({True, False, True, False}, {CleanerConfig.Options.ScanInternetCookies, CleanerConfig.Options.ScanEventLogs, CleanerConfig.Options.ScanDumpFiles, CleanerConfig.Options.ScanWindowsTemp})
         Assert.IsTrue(CleanerConfig.Options.ScanRecentFiles)
         Assert.IsEmpty(CleanerConfig.Options.BadFF)
         Assert.AreEqual(2, CleanerConfig.Options.ProtectedPaths.Count)
@@ -127,5 +130,10 @@ Public Class DiskAndConfigTests
         Assert.IsTrue(CleanerConfig.PathInspector.IsCleanableDirectory(Path.Combine(root, ".hidden")))
         Assert.IsFalse(CleanerConfig.PathInspector.IsCleanableDirectory(Path.Combine(root, "sub")))
         Assert.IsFalse(CleanerConfig.PathInspector.IsSystemFile(Path.Combine(root, "a.txt")))
+        Assert.IsTrue(CleanerConfig.PathInspector.IsHiddenFile(Path.Combine(root, ".hidden")))
+        Assert.IsFalse(CleanerConfig.PathInspector.IsHiddenFile(Path.Combine(root, "a.txt")))
+        Dim readOnlyDir As New DirectoryInfo(Path.Combine(root, "sub"))
+        readOnlyDir.Attributes = readOnlyDir.Attributes Or FileAttributes.ReadOnly
+        Assert.IsFalse(CleanerConfig.PathInspector.IsSystemDirectory(readOnlyDir.FullName))
     End Sub
 End Class

@@ -73,4 +73,11 @@ Public Class ResultsPanelTests
         End Using
         SavedListTests.ForgetUnselectedItems()
     End Sub
+
+    <Test>
+    Public Sub ScanFinishesWhenNoHostHandlesCompletion()
+        CleanerConfig.Initialize()
+        Dim panel As New ResultsPanel(Of FileSystemItem)(New Panel(), New Button(), New Label(), New FileCleaner("quietroot"), Directory.CreateDirectory("quietapp").FullName)
+        Assert.DoesNotThrow(Sub() panel.BeginScan(False))
+    End Sub
 End Class
