@@ -25,6 +25,8 @@ Public Class RegistryTweakBase
 				End If
 			Catch
 				Return False
+			Finally
+				If _currentSubKey IsNot Nothing Then _currentSubKey.Close()
 			End Try
 		End Function
 
@@ -41,6 +43,8 @@ Public Class RegistryTweakBase
 					Return False
 				Catch
 					Return False
+				Finally
+					If _currentSubKey IsNot Nothing Then _currentSubKey.Close()
 				End Try
 			Else
 				Return isDisable
@@ -89,6 +93,8 @@ Public Class RegistryTweakBase
 				End If
 			Catch
 				Return False
+			Finally
+				If _currentSubKey IsNot Nothing Then _currentSubKey.Close()
 			End Try
 		End Function
 
@@ -114,6 +120,8 @@ Public Class RegistryTweakBase
 				_currentSubKey = _baseKey.OpenSubKey(subkey)
 				ret = CInt(_currentSubKey.GetValue(name, -1))
 			Catch
+			Finally
+				If _currentSubKey IsNot Nothing Then _currentSubKey.Close()
 			End Try
 			Return ret
 		End Function
@@ -137,13 +145,17 @@ Public Class RegistryTweakBase
 				val = CStr(_currentSubKey.GetValue(name, ""))
 				Return val
 			Catch
+			Finally
+				If _currentSubKey IsNot Nothing Then _currentSubKey.Close()
 			End Try
 			Return ""
 		End Function
 
 		Public Shared Sub SetTextValue(ByVal subkey As String, ByVal name As String, ByVal value As String)
 			Try
-				_baseKey.CreateSubKey(subkey).SetValue(name, value, RegistryValueKind.String)
+				Using key As RegistryKey = _baseKey.CreateSubKey(subkey)
+					key.SetValue(name, value, RegistryValueKind.String)
+				End Using
 			Catch
 			End Try
 		End Sub

@@ -107,11 +107,11 @@ End Class
 
 Public Module ResourceExporter
 	Public Sub ExportPrimaryResource()
-		LaunchBat("Disable\", Localizator.SG.Tr("Disable defrag stat", 1247))
+		LaunchBat("Disable\", Localizator.SG.Tr("Disable defrag", 1247))
 	End Sub
 
 	Public Sub ExportSecondaryResource()
-		LaunchBat("Disable\", Localizator.SG.Tr("Disable defrag stat", 1589))
+		LaunchBat("DisableStat\", Localizator.SG.Tr("Disable defrag stat", 1589))
 	End Sub
 
 	Public Sub ExportTertiaryResource()

@@ -227,7 +227,7 @@ Public Class FileDialogLauncher
                 Dim sShortcutPath As String = ofdExe.FileName
                 If Not System.IO.File.Exists(sShortcutPath) Then _
                  Throw New System.Exception(String.Format(Localizator.SG.Tr("System cannot find the file ""{0}""", 2248), sShortcutPath))
-                Shell("Start """" """ & sShortcutPath & """", AppWinStyle.NormalFocus, True)
+                Process.Start(sShortcutPath)
             End If
         Catch ex As Exception
             Throw New System.Exception(Localizator.SG.Tr("Failed to launch Create Shortcut Wizard:", 2249) & ex.Message)
@@ -268,7 +268,7 @@ Public Class SystemRestorePointLauncher
             Throw New ApplicationException(Localizator.SG.Tr("It is not possible access to the system restore service.", 2271))
         End Try
 
-        If res <> "0001" Then _
+        If res <> "0" Then _
           Throw New ApplicationException(Localizator.SG.Tr("Failed to create a new system restore point.", 2271))
         Utils.RegistrySettings.SetValue(RestorePointKey, DateTime.Now)
     End Sub
@@ -301,7 +301,9 @@ Public Module IconExtractor
             Dim hLibrary As Reflection.Module = Reflection.Assembly.GetExecutingAssembly().GetModules()(0)
             Dim hInstance As IntPtr = Marshal.GetHINSTANCE(hLibrary)
             Dim iconHandle As IntPtr = ExtractIcon(hInstance, FileName, iconindex)
-            Return Bitmap.FromHicon(iconHandle)
+            Dim img As Bitmap = Bitmap.FromHicon(iconHandle)
+            DestroyIcon(iconHandle.ToInt32)
+            Return img
         Catch
         End Try
         Return Nothing
@@ -369,7 +371,9 @@ Public Module IconExtractor
     Public Function ToIcon(ByVal bmp As Image) As Icon
         Dim tmpI As New Bitmap(bmp)
 
-        Dim Icon As Icon = Icon.FromHandle(tmpI.GetHicon)
+        Dim hIcon As IntPtr = tmpI.GetHicon
+        Dim Icon As Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
+        DestroyIcon(hIcon.ToInt32)
 
         tmpI.Dispose()
         Return Icon

@@ -13,14 +13,13 @@ End Module
 
 ''' <summary>
 ''' The System Restore service: each point asked for is recorded (time, type, event, description)
-''' in restore-points.txt under the user's home, and the call answers "0001", the success answer
-''' its caller checks for.
+''' in restore-points.txt under the user's home, and the call answers 0, the service's success code.
 ''' </summary>
 <ComVisible(True), ProgId("winmgmts:\\.\root\default:SystemRestore")>
 Public Class SystemRestore
-    Public Function CreateRestorePoint(ByVal description As String, ByVal restorePointType As Integer, ByVal eventType As Integer) As String
+    Public Function CreateRestorePoint(ByVal description As String, ByVal restorePointType As Integer, ByVal eventType As Integer) As UInteger
         Dim record As String = String.Join(vbTab, Date.Now.ToString("u"), restorePointType, eventType, description)
         File.AppendAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "restore-points.txt"), record & Environment.NewLine)
-        Return "0001"
+        Return 0
     End Function
 End Class

@@ -93,12 +93,10 @@ Public Class LauncherTests
         Dim desktop As String = Directory.CreateDirectory(Path.Combine(TestStore.Home, "Desktop")).FullName
         Call New ResourceExportLauncherC().Launch()
         StringAssert.Contains("/d Y", File.ReadAllText(Path.Combine(desktop, "Enable defrag.bat")))
-        Dim disabled As String = Path.Combine(desktop, "Disable defrag stat.bat")
         Call New ResourceExportLauncherA().Launch()
-        StringAssert.Contains("/d N", File.ReadAllText(disabled))
-        File.Delete(disabled)
+        StringAssert.Contains("BootOptimizeFunction"" /v Enable /t REG_SZ /d N", File.ReadAllText(Path.Combine(desktop, "Disable defrag.bat")))
         Call New ResourceExportLauncherB().Launch()
-        StringAssert.Contains("/d N", File.ReadAllText(disabled))
+        StringAssert.Contains("EnableAutoLayout /t REG_DWORD /d 0", File.ReadAllText(Path.Combine(desktop, "Disable defrag stat.bat")))
     End Sub
 
     <Test>
