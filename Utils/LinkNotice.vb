@@ -4,7 +4,7 @@ Public Class LinkNotice
     Private ReadOnly m_sUpdateSiteUrl As String
 
 
-    Private Sub NoPredefinedAction()
+    Private Sub OpenUpdateSite()
         Dim siteUri As Uri = Nothing
         If Uri.TryCreate(m_sUpdateSiteUrl, UriKind.Absolute, siteUri) AndAlso _
             (siteUri.Scheme = Uri.UriSchemeHttp OrElse siteUri.Scheme = Uri.UriSchemeHttps) Then
@@ -20,7 +20,7 @@ Public Class LinkNotice
         Me.Detail = sDetail
         Me.Footer = sFooter
         IsDismissible = bDismissible
-        Me.Action = New MethodInvoker(AddressOf NoPredefinedAction)
+        Me.Action = New MethodInvoker(AddressOf OpenUpdateSite)
         m_sUpdateSiteUrl = sUpdateSiteUrl
     End Sub
 End Class

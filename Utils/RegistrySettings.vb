@@ -66,37 +66,37 @@ Public Class RegistrySettings
     Private Shared Function GetValue(Of T)(ByVal regkey As RegistryKey, ByVal sGroup As String, ByVal defaultValue As T) As T
         Try
 
-            Dim temp As Object
-            If m_dictionary.TryGetValue(sGroup, temp) Then
-                Return DirectCast(temp, T)
+            Dim cached As Object
+            If m_dictionary.TryGetValue(sGroup, cached) Then
+                Return DirectCast(cached, T)
             End If
-            Dim foo As Object = regkey.GetValue(sGroup, defaultValue)
-            If foo Is Nothing Then
+            Dim stored As Object = regkey.GetValue(sGroup, defaultValue)
+            If stored Is Nothing Then
                 m_dictionary(sGroup) = defaultValue
                 Return defaultValue
             End If
-            If TypeOf foo Is Integer Then
-                m_dictionary(sGroup) = foo
-                Return DirectCast(foo, T)
+            If TypeOf stored Is Integer Then
+                m_dictionary(sGroup) = stored
+                Return DirectCast(stored, T)
             End If
-            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("size") Then
-                Dim s As Size = StringToSize(DirectCast(foo, String))
+            If TypeOf stored Is String AndAlso DirectCast(stored, String).StartsWith("size") Then
+                Dim s As Size = StringToSize(DirectCast(stored, String))
                 m_dictionary(sGroup) = s
                 Return DirectCast(Convert.ChangeType(s, GetType(T)), T)
             End If
-            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("[p=") Then
-                Dim s As Point = StringToPoint(DirectCast(foo, String))
+            If TypeOf stored Is String AndAlso DirectCast(stored, String).StartsWith("[p=") Then
+                Dim s As Point = StringToPoint(DirectCast(stored, String))
                 m_dictionary(sGroup) = s
                 Return DirectCast(Convert.ChangeType(s, GetType(T)), T)
             End If
-            If TypeOf foo Is String AndAlso DirectCast(foo, String).StartsWith("#FF") Then
-                Dim defColor As Color = StringToColor(DirectCast(foo, String))
+            If TypeOf stored Is String AndAlso DirectCast(stored, String).StartsWith("#FF") Then
+                Dim defColor As Color = StringToColor(DirectCast(stored, String))
                 m_dictionary(sGroup) = defColor
                 Return DirectCast(Convert.ChangeType(defColor, GetType(T)), T)
             End If
             ' strange trick to be able to convert everything to T
-            m_dictionary(sGroup) = Convert.ChangeType(foo, GetType(T))
-            Return DirectCast(Convert.ChangeType(foo, GetType(T)), T)
+            m_dictionary(sGroup) = Convert.ChangeType(stored, GetType(T))
+            Return DirectCast(Convert.ChangeType(stored, GetType(T)), T)
         Catch exc As Exception
             Suppress(exc)
             If m_dictionary IsNot Nothing AndAlso sGroup IsNot Nothing Then

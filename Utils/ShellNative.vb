@@ -8,13 +8,13 @@ Public Class ShellNative
     ''' STRRET: the kind of the name, then the union holding it (a pointer on 64-bit Windows at offset 8).
     ''' </summary>
     <StructLayout(LayoutKind.Explicit, Size:=272)> _
-    Public Structure ShellName
+    Public Structure STRRET
         <FieldOffset(0)> Public uType As UInteger
         <FieldOffset(8)> Public pOleStr As IntPtr
     End Structure
 
     <DllImport("shlwapi.dll", CharSet:=CharSet.Unicode)> _
-    Public Shared Function StrRetToBSTR(ByRef pstr As ShellName, ByVal pidl As IntPtr, <MarshalAs(UnmanagedType.BStr)> ByRef pbstr As String) As Integer
+    Public Shared Function StrRetToBSTR(ByRef pstr As STRRET, ByVal pidl As IntPtr, <MarshalAs(UnmanagedType.BStr)> ByRef pbstr As String) As Integer
     End Function
 
     <DllImport("shell32.dll", CharSet:=CharSet.Unicode)> _

@@ -30,7 +30,7 @@ Public Class UpdateChecker
     End Sub
 
     Private Sub DownloadUpdateLatestVersion()
-        Dim oldculture As System.IFormatProvider = _
+        Dim culture As System.IFormatProvider = _
                 New CultureInfo("en-US", True)
 
         Dim sRequest As String = String.Format(_url)
@@ -59,7 +59,7 @@ Public Class UpdateChecker
 
                             'version
                             If curNode("version") IsNot Nothing Then
-                                Dim iVersion As Integer = Integer.Parse(curNode("version").InnerText, oldculture)
+                                Dim iVersion As Integer = Integer.Parse(curNode("version").InnerText, culture)
                                 Dim sVersionType As String = If(curNode("versionvs") Is Nothing, "single", curNode("versionvs").InnerText)
                                 If (sVersionType = "single") AndAlso (iVersion <> _currentVersion) OrElse _
                                     ((sVersionType = "<") AndAlso (_currentVersion >= iVersion)) OrElse _

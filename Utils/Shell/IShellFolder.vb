@@ -12,7 +12,7 @@ Public Interface IShellFolder
     <PreserveSig()> Function CreateViewObject(ByVal hwndOwner As IntPtr, ByVal riid As Guid, <OutAttribute()> ByRef ppv As IntPtr) As Integer
     <PreserveSig()> Function GetAttributesOf(ByVal cidl As UInteger, <MarshalAs(UnmanagedType.LPArray, SizeParamIndex:=0)> ByVal apidl() As IntPtr, ByRef rgfInOut As UInteger) As Integer
     <PreserveSig()> Function GetUIObjectOf(ByVal hwndOwner As IntPtr, ByVal cidl As UInteger, ByVal apidl() As IntPtr, ByVal riid As Guid, ByRef rgfReserved As UInteger, <OutAttribute()> ByRef ppv As IntPtr) As Integer
-    <PreserveSig()> Function GetDisplayNameOf(ByVal pidl As IntPtr, ByVal uFlags As UInteger, <OutAttribute()> ByRef pName As ShellNative.ShellName) As Integer
+    <PreserveSig()> Function GetDisplayNameOf(ByVal pidl As IntPtr, ByVal uFlags As UInteger, <OutAttribute()> ByRef pName As ShellNative.STRRET) As Integer
     <PreserveSig()> Function SetNameOf(ByVal hwnd As IntPtr, ByVal pidl As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal pszName As String, ByVal uFlags As UInteger, <OutAttribute()> ByRef ppidlOut As IntPtr) As Integer
 End Interface
 End Namespace

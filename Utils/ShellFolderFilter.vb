@@ -12,10 +12,10 @@ Public Class ShellFolderFilter
     'examines a pidl for inclusion in the file dialog box
     Public Function ShouldShow(ByVal psf As Object, ByVal pidlFolder As IntPtr, ByVal pidlItem As IntPtr) As Integer Implements Utils.Shell.IFolderFilter.ShouldShow
         Dim folder As Utils.Shell.IShellFolder = DirectCast(psf, Utils.Shell.IShellFolder)
-        Dim strRet As ShellNative.ShellName
+        Dim strRet As ShellNative.STRRET
         folder.GetDisplayNameOf(pidlItem, &H8000UI, strRet)
         Dim fileName As String
-        ShellNative.StrRetToBSTR(strRet, CType(0, IntPtr), fileName)
+        ShellNative.StrRetToBSTR(strRet, IntPtr.Zero, fileName)
         ' if we have a folder, always show it
         Dim apidl As IntPtr() = New IntPtr(0) {}
         apidl(0) = pidlItem
@@ -42,14 +42,14 @@ End Class
 
 Public Class RecentDocuments
     Public Shared Sub AddRecentDocument(ByVal path As String)
-        ShellNative.SHAddToRecentDocs(CUInt(Tier.Tertiary), path)
+        ShellNative.SHAddToRecentDocs(CUInt(ShardFlags.PathW), path)
     End Sub
     Public Shared Sub ClearRecentDocuments()
-        ShellNative.SHAddToRecentDocs(CUInt(Tier.Primary), IntPtr.Zero)
+        ShellNative.SHAddToRecentDocs(CUInt(ShardFlags.Pidl), IntPtr.Zero)
     End Sub
-    Public Enum Tier As Integer
-        Primary = 1
-        Secondary = 2
-        Tertiary = 3
+    Public Enum ShardFlags As Integer
+        Pidl = 1
+        PathA = 2
+        PathW = 3
     End Enum
 End Class
