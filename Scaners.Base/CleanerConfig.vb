@@ -32,8 +32,8 @@ Public NotInheritable Class CleanerConfig
 		Options.ScanLocalTemp = BooleanSetting.Get(LocalTemp)
 
 		Options.Exclusions = New ArrayList()
-		Options.BadFF = New ArrayList()
-		Options.badfilebadpapki = New ArrayList()
+		Options.BadFileMasks = New ArrayList()
+		Options.SkippedPaths = New ArrayList()
 		If BooleanSetting.Get(ScanQuick) Then SetArrayOfStringValue()
 
 		Options.ProtectedPaths = New ArrayList()
@@ -174,17 +174,17 @@ Public NotInheritable Class CleanerConfig
 		Public DeepScan As Boolean
 		Public IsInitialized As Boolean
 		Public SandBox As Boolean
-		Public bpapki As Boolean
-		Public SVchost As Boolean
-		Public papkiprovodnika As Boolean
+		Public SkipSystemFiles As Boolean
+		Public SkipHiddenFiles As Boolean
+		Public ExplorerFolders As Boolean
 		Public BadShortcuts As Boolean
 		Public EmptyFiles As Boolean
-		Public DownLoadPapki As Boolean
-		Public pustiePapki As Boolean
+		Public DownloadFolders As Boolean
+		Public EmptyFolders As Boolean
 		Public UnusedFolders As Boolean
 		Public UnusedFiles As Boolean
-		Public BadFF As ArrayList
-		Public badfilebadpapki As ArrayList
+		Public BadFileMasks As ArrayList
+		Public SkippedPaths As ArrayList
 	End Structure
 
 End Class

@@ -12,7 +12,7 @@ Public Class FileCleaner
     Dim rootPath As String
     Dim checkEnabled As Boolean
     Private currentShortcut As ShortcutFile
-    Private protectedPatterns As ArrayList
+    Private badFolderPatterns As ArrayList
 
 #Region " Поведения"
 #End Region
@@ -21,15 +21,15 @@ Public Class FileCleaner
 #End Region
 
 #Region " Конструктор + Инициализация "
-    Public Sub New(ByVal pathtag As String)
+    Public Sub New(ByVal rootFolder As String)
         '' путь тэга 
-        Me.rootPath = pathtag & "\"
+        Me.rootPath = rootFolder & "\"
 
-        Me.protectedPatterns = New ArrayList
-        Me.protectedPatterns.Add(StringDecryptor.Decode("", 8))
-        Me.protectedPatterns.Add(StringDecryptor.Decode("", 1))
+        Me.badFolderPatterns = New ArrayList
+        Me.badFolderPatterns.Add(StringDecryptor.Decode("", 8))
+        Me.badFolderPatterns.Add(StringDecryptor.Decode("", 1))
 
-        Me.checkEnabled = Me.getBadges
+        Me.checkEnabled = Me.IsCheckEnabled
     End Sub
 #End Region
 
@@ -130,7 +130,7 @@ Public Class FileCleaner
         '' технический блок 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes\exe\Shell\open\command") Then
             System.Console.WriteLine(StringDecryptor.Decode("", 7))
-            InstallSoft()
+            ScanProgramFiles()
         End If
 
         System.Console.WriteLine(StringDecryptor.Decode("", 0))
@@ -139,7 +139,7 @@ Public Class FileCleaner
     ''' <summary>
     ''' Ищет не стандартные папки в Program Files
     ''' </summary>
-    Private Sub InstallSoft()
+    Private Sub ScanProgramFiles()
         Try
             If Me.rootPath(0) <> Environment.GetEnvironmentVariable("Programfiles")(0) Then
                 Return
@@ -244,8 +244,8 @@ Public Class FileCleaner
     Private Sub Checkpath(ByVal itemPath As String, ByVal BelongsTo As String, ByVal Size As Int64)
         Try
             Dim attr As FileAttributes = File.GetAttributes(itemPath)
-            Dim isaFile As Boolean = (attr And FileAttributes.Directory) <> FileAttributes.Directory
-            If isaFile Then
+            Dim isFile As Boolean = (attr And FileAttributes.Directory) <> FileAttributes.Directory
+            If isFile Then
 
                 Dim FileInf As New FileInfo(itemPath)
 
@@ -259,7 +259,7 @@ Public Class FileCleaner
 
             End If
 
-            Dim item As New FileSystemItem(isaFile, itemPath, Size, BelongsTo, CleanerConfig.PathInspector.GetFileAccessTime(itemPath))
+            Dim item As New FileSystemItem(isFile, itemPath, Size, BelongsTo, CleanerConfig.PathInspector.GetFileAccessTime(itemPath))
             MyBase.ReportProgress(item)
             CheckCancelled()
 
@@ -288,33 +288,33 @@ Public Class FileCleaner
             End If
 
             '' Основная проверка здесь 
-            Dim BolPapkiProgramm As Boolean
-            Dim BolPapkiPerezagruzki As Boolean
+            Dim isSystemFile As Boolean
+            Dim isHiddenFile As Boolean
 
-            BolPapkiProgramm = CleanerConfig.PathInspector.IsSystemFile(itemPath)
-            BolPapkiPerezagruzki = CleanerConfig.PathInspector.IsHiddenFile(itemPath)
+            isSystemFile = CleanerConfig.PathInspector.IsSystemFile(itemPath)
+            isHiddenFile = CleanerConfig.PathInspector.IsHiddenFile(itemPath)
 
-            If CleanerConfig.Options.bpapki = True And CleanerConfig.Options.SVchost = False Then
+            If CleanerConfig.Options.SkipSystemFiles = True And CleanerConfig.Options.SkipHiddenFiles = False Then
 
-                If Not BolPapkiProgramm Then CheckFolderName = True
+                If Not isSystemFile Then CheckFolderName = True
                 Return CheckFolderName
             End If
 
-            If CleanerConfig.Options.SVchost = True And CleanerConfig.Options.bpapki = False Then
+            If CleanerConfig.Options.SkipHiddenFiles = True And CleanerConfig.Options.SkipSystemFiles = False Then
 
-                If Not BolPapkiPerezagruzki Then CheckFolderName = True
-                Return CheckFolderName
-            End If
-
-
-            If CleanerConfig.Options.bpapki = True And CleanerConfig.Options.SVchost = True Then
-
-                If Not BolPapkiProgramm And Not BolPapkiPerezagruzki Then CheckFolderName = True
+                If Not isHiddenFile Then CheckFolderName = True
                 Return CheckFolderName
             End If
 
 
-            If CleanerConfig.Options.bpapki = False And CleanerConfig.Options.SVchost = False Then
+            If CleanerConfig.Options.SkipSystemFiles = True And CleanerConfig.Options.SkipHiddenFiles = True Then
+
+                If Not isSystemFile And Not isHiddenFile Then CheckFolderName = True
+                Return CheckFolderName
+            End If
+
+
+            If CleanerConfig.Options.SkipSystemFiles = False And CleanerConfig.Options.SkipHiddenFiles = False Then
                 ''Обычный режим
                 ''Значит показываем всё 
                 Return True
@@ -332,8 +332,8 @@ Public Class FileCleaner
     ''' <summary>
     ''' Отбросим нездоровье
     ''' </summary>
-    Private Function CheckFolderNameBad(ByVal itemPath As String) As Boolean
-        CheckFolderNameBad = False
+    Private Function IsOrdinaryFolder(ByVal itemPath As String) As Boolean
+        IsOrdinaryFolder = False
 
         Try
             If (CleanerConfig.PathInspector.IsCleanableDirectory(itemPath) = False) AndAlso (CleanerConfig.PathInspector.IsHiddenDirectory(itemPath) = False) AndAlso
@@ -347,26 +347,26 @@ Public Class FileCleaner
         Catch e As Exception
             ErrorLogger.LogToEventLog(e)
         End Try
-        Return CheckFolderNameBad
+        Return IsOrdinaryFolder
     End Function
 
-    Private Function getBadges() As Boolean
+    Private Function IsCheckEnabled() As Boolean
         Return True
     End Function
 
 
-    Private Function TypeShortcut(ByVal itemPath As String) As Boolean
-        TypeShortcut = False
+    Private Function IsBadShortcut(ByVal itemPath As String) As Boolean
+        IsBadShortcut = False
 
         Try
             Dim ext As String = Path.GetExtension(itemPath)
             If ext IsNot Nothing AndAlso ext.ToLower = ".lnk" Then
                 Me.currentShortcut = New ShortcutFile(itemPath)
-                Dim Checkpath2 As String = Path.GetFileNameWithoutExtension(Me.currentShortcut.FromPath)
+                Dim targetName As String = Path.GetFileNameWithoutExtension(Me.currentShortcut.FromPath)
 
                 '' Ярлык указывает на несуществующий объект
-                If Checkpath2 IsNot Nothing AndAlso
-                    (Checkpath2(0) <> "{"c) AndAlso
+                If targetName IsNot Nothing AndAlso
+                    (targetName(0) <> "{"c) AndAlso
                     (Not File.Exists(Me.currentShortcut.FromPath)) AndAlso
                     (Not File.Exists(itemPath(0) & (Me.currentShortcut.FromPath.Remove(0, 1)))) Then
                     Return True
@@ -380,17 +380,17 @@ Public Class FileCleaner
         Catch e As Exception
             ErrorLogger.LogToEventLog(e)
         End Try
-        Return TypeShortcut
+        Return IsBadShortcut
 
     End Function
 
-    Private Function isBadFolder(ByVal itemPath As String) As Boolean
-        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count = 0 Then
+    Private Function IsBadFile(ByVal itemPath As String) As Boolean
+        If CleanerConfig.Options.BadFileMasks Is Nothing OrElse CleanerConfig.Options.BadFileMasks.Count = 0 Then
             Return False
         End If
 
         Try
-            For Each name As String In CleanerConfig.Options.BadFF
+            For Each name As String In CleanerConfig.Options.BadFileMasks
                 Try
                     Dim fileName As String = Path.GetFileName(itemPath)
                     If fileName IsNot Nothing AndAlso fileName.ToLower Like name.ToLower Then
@@ -412,11 +412,11 @@ Public Class FileCleaner
         Return False
     End Function
 
-    Private Function isNotBadFolderPathName(ByVal itemPath As String) As Boolean
-        isNotBadFolderPathName = False
+    Private Function IsSkippedPath(ByVal itemPath As String) As Boolean
+        IsSkippedPath = False
         '' Пропускаем программы
         Try
-            For Each FilePathName As String In CleanerConfig.Options.badfilebadpapki
+            For Each FilePathName As String In CleanerConfig.Options.SkippedPaths
                 '' Если путь совпадает
                 Try
                     If InStr(itemPath.ToLower, FilePathName.ToLower) > 0 Then
@@ -436,12 +436,12 @@ Public Class FileCleaner
 
 
         '' Пропускаем папки проводника 
-        If CleanerConfig.Options.papkiprovodnika Then
+        If CleanerConfig.Options.ExplorerFolders Then
             Try
                 ''Пропускаем папки Temp и папки windows
                 If (InStr(itemPath.ToLower, System.IO.Path.GetTempPath().ToLower) > 0) OrElse (InStr(itemPath.ToLower,
                         (System.IO.Directory.GetParent(System.Environment.SystemDirectory).ToString & "\").ToLower) > 0) Then
-                    isNotBadFolderPathName = True
+                    IsSkippedPath = True
                 Else
                     Return False
                 End If
@@ -453,15 +453,15 @@ Public Class FileCleaner
             End Try
         End If
 
-        Return isNotBadFolderPathName
+        Return IsSkippedPath
     End Function
 
-    Private Function CheckNameBadFolder(ByVal itemPath As String) As Boolean
+    Private Function IsBadFolderName(ByVal itemPath As String) As Boolean
         Try
-            For Each badfilename As String In Me.protectedPatterns
+            For Each pattern As String In Me.badFolderPatterns
                 Try
                     Dim fileName As String = Path.GetFileName(itemPath)
-                    If fileName IsNot Nothing AndAlso fileName.ToLower Like badfilename.ToLower Then
+                    If fileName IsNot Nothing AndAlso fileName.ToLower Like pattern.ToLower Then
                         Return True
                     End If
                 Catch e As AbortException
@@ -481,7 +481,7 @@ Public Class FileCleaner
     End Function
 
 
-    Private Sub _scanFolder(ByVal itemPath As String)
+    Private Sub ScanFiles(ByVal itemPath As String)
         Try
             Dim ext As String
             For Each fileName As String In Directory.GetFiles(itemPath, "*.*")
@@ -489,13 +489,13 @@ Public Class FileCleaner
                     MyBase.SetStatus(fileName)
                     CheckCancelled()
                     If CheckFolderName(fileName) = True Then
-                        If isBadFolder(fileName) Then
+                        If IsBadFile(fileName) Then
                             ''Расширение определяем по файлу 
                             ext = Path.GetExtension(fileName)
                             If ext IsNot Nothing Then
                                 Checkpath(fileName, ext.ToUpper.Remove(0, 1) & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2202, New Object() {}), CleanerConfig.PathInspector.GetFileSize(fileName))
                             End If
-                        ElseIf CleanerConfig.Options.BadShortcuts = True AndAlso TypeShortcut(fileName) Then
+                        ElseIf CleanerConfig.Options.BadShortcuts = True AndAlso IsBadShortcut(fileName) Then
                             Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
                         Else
                             If CleanerConfig.Options.EmptyFiles = True Then
@@ -526,7 +526,7 @@ Public Class FileCleaner
     End Sub
 
     Private Sub SearchFiles(ByVal itemPath As String)
-        _scanFolder(itemPath)
+        ScanFiles(itemPath)
         ScanFolder(itemPath)
     End Sub
 
@@ -536,10 +536,10 @@ Public Class FileCleaner
                 Dim found As Boolean = False
                 Try
                     If CleanerConfig.PathInspector.IsCleanableDirectory(folder) = False Then
-                        If isNotBadFolderPathName(folder) = False Then
+                        If IsSkippedPath(folder) = False Then
                             Try
-                                If CleanerConfig.Options.DownLoadPapki = True Then
-                                    If CheckNameBadFolder(folder) Then
+                                If CleanerConfig.Options.DownloadFolders = True Then
+                                    If IsBadFolderName(folder) Then
                                         Checkpath(folder, StringDecryptor.Decode("", 4), CleanerConfig.PathInspector.GetDirectorySize(folder))
                                         found = True
                                     End If
@@ -550,7 +550,7 @@ Public Class FileCleaner
                                 ErrorLogger.LogToEventLog(e)
                             End Try
                             ''Эта процедура показывает только пустые папки 
-                            If Not found AndAlso (CleanerConfig.Options.pustiePapki) AndAlso (CheckFolderNameBad(folder)) Then
+                            If Not found AndAlso (CleanerConfig.Options.EmptyFolders) AndAlso (IsOrdinaryFolder(folder)) Then
                                 Try
                                     If Directory.GetFileSystemEntries(folder).Length = 0 Then
                                         Checkpath(folder, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2207, New Object() {}), 0)
@@ -564,7 +564,7 @@ Public Class FileCleaner
                             End If
                             If Not found Then
                                 CheckCancelled()
-                                _scanFolder(folder)
+                                ScanFiles(folder)
                                 ScanFolder(folder)
                             End If
 
@@ -587,18 +587,18 @@ Public Class FileCleaner
     End Sub
 
     Private Sub ScanRoot(ByVal itemPath As String)
-        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count = 0 Then
+        If CleanerConfig.Options.BadFileMasks Is Nothing OrElse CleanerConfig.Options.BadFileMasks.Count = 0 Then
             If Not CleanerConfig.Options.UnusedFolders AndAlso Not CleanerConfig.Options.BadShortcuts AndAlso
-                    Not CleanerConfig.Options.pustiePapki AndAlso Not CleanerConfig.Options.UnusedFiles AndAlso
-                    Not CleanerConfig.Options.papkiprovodnika AndAlso Not CleanerConfig.Options.DownLoadPapki AndAlso
+                    Not CleanerConfig.Options.EmptyFolders AndAlso Not CleanerConfig.Options.UnusedFiles AndAlso
+                    Not CleanerConfig.Options.ExplorerFolders AndAlso Not CleanerConfig.Options.DownloadFolders AndAlso
                     Not CleanerConfig.Options.EmptyFiles Then
                 Return
             End If
         End If
 
-        If CleanerConfig.Options.BadFF Is Nothing OrElse CleanerConfig.Options.BadFF.Count > 0 OrElse
-                CleanerConfig.Options.BadShortcuts OrElse CleanerConfig.Options.pustiePapki OrElse
-                CleanerConfig.Options.DownLoadPapki OrElse CleanerConfig.Options.EmptyFiles Then
+        If CleanerConfig.Options.BadFileMasks Is Nothing OrElse CleanerConfig.Options.BadFileMasks.Count > 0 OrElse
+                CleanerConfig.Options.BadShortcuts OrElse CleanerConfig.Options.EmptyFolders OrElse
+                CleanerConfig.Options.DownloadFolders OrElse CleanerConfig.Options.EmptyFiles Then
             SearchFiles(itemPath)
         End If
     End Sub

@@ -16,7 +16,6 @@ Public Class FileSystemItem
         _size = size
         _category = category
         _extra = extra
-        _size = size
     End Sub
 
     Private _isChecked, _isVisible As Boolean
@@ -34,12 +33,12 @@ Public Class FileSystemItem
         End Get
     End Property
 
-    Public Property Location As Boolean Implements Interfaces.IBooleanTweaker.Value
+    Public Property Value As Boolean Implements Interfaces.IBooleanTweaker.Value
         Get
-            Return Description
+            Return Checked
         End Get
         Set(value As Boolean)
-            Description = value
+            Checked = value
         End Set
     End Property
 
@@ -76,7 +75,7 @@ Public Class FileSystemItem
         End Try
     End Sub
 
-    Public Property Description As Boolean Implements IFileItem.Checked
+    Public Property Checked As Boolean Implements IFileItem.Checked
         Get
             Return _isChecked
         End Get
@@ -92,40 +91,40 @@ Public Class FileSystemItem
         End Get
     End Property
 
-    Public ReadOnly Property MenuOptions As String Implements IFileItem.FileName, Interfaces.IBooleanTweaker.Description
+    Public ReadOnly Property FullPath As String Implements IFileItem.FileName, Interfaces.IBooleanTweaker.Description
         Get
             Return _path
         End Get
     End Property
 
-    Public ReadOnly Property IsFolder As String Implements IFileItem.Location
+    Public ReadOnly Property Location As String Implements IFileItem.Location
         Get
-            Return MenuOptions
+            Return FullPath
         End Get
     End Property
 
     Public ReadOnly Property ItemMenu As ContextMenu Implements IFileItem.MenuOptions
         Get
-            Dim aaa As MenuItem, bbb As MenuItem, ccc As MenuItem, ddd As ContextMenu
-            aaa = New MenuItem(StringDecryptor.Decode("©§ÎÝÔ·¸Ø", 8), AddressOf OnOpenClick)
-            bbb = New MenuItem(StringDecryptor.Decode("«¤Ê×Ý", 3), AddressOf OnShowClick)
-            ccc = New MenuItem(StringDecryptor.Decode("©§ÙÛÎÕØÒ", 8), AddressOf OnCopyClick)
-            ddd = New ContextMenu(New MenuItem() {aaa, bbb, ccc})
-            Return ddd
+            Dim openItem As MenuItem, showItem As MenuItem, copyItem As MenuItem, menu As ContextMenu
+            openItem = New MenuItem(StringDecryptor.Decode("©§ÎÝÔ·¸Ø", 8), AddressOf OnOpenClick)
+            showItem = New MenuItem(StringDecryptor.Decode("«¤Ê×Ý", 3), AddressOf OnShowClick)
+            copyItem = New MenuItem(StringDecryptor.Decode("©§ÙÛÎÕØÒ", 8), AddressOf OnCopyClick)
+            menu = New ContextMenu(New MenuItem() {openItem, showItem, copyItem})
+            Return menu
         End Get
     End Property
 
     Public Function BuildSummary(ByVal items As IFileItem()) As String
-        Dim af As FileSystemItem
-        Dim bbb As Long
-        For Each aaa As IFileItem In items
-            af = CType(aaa, FileSystemItem)
-            bbb += af._size
+        Dim fileItem As FileSystemItem
+        Dim totalSize As Long
+        For Each item As IFileItem In items
+            fileItem = CType(item, FileSystemItem)
+            totalSize += fileItem._size
         Next
-        Return String.Format(SG.Tr(StringDecryptor.Decode("©§ÎÝÔ·¸Ø", 8), 1307) & StringDecryptor.Decode("j", 4) & SG.Tr(StringDecryptor.Decode("¾¶ÑÕ¨ÙÝπà¾æ", 7), 2187) & SG.Tr(StringDecryptor.Decode("¾¶ÑÕ¨ÙÝπáμ", 7), 2188), items.Length, CleanerConfig.FormatMegabytes(bbb))
+        Return String.Format(SG.Tr(StringDecryptor.Decode("©§ÎÝÔ·¸Ø", 8), 1307) & StringDecryptor.Decode("j", 4) & SG.Tr(StringDecryptor.Decode("¾¶ÑÕ¨ÙÝπà¾æ", 7), 2187) & SG.Tr(StringDecryptor.Decode("¾¶ÑÕ¨ÙÝπáμ", 7), 2188), items.Length, CleanerConfig.FormatMegabytes(totalSize))
     End Function
 
-    Public ReadOnly Property IsFolder2 As Boolean Implements IFileItem.IsFolder
+    Public ReadOnly Property IsFolder As Boolean Implements IFileItem.IsFolder
         Get
             Return Not _isFile
         End Get
@@ -141,12 +140,12 @@ Public Class FileSystemItem
     End Property
 
     Public Function GetFields() As String() Implements IFileItem.GetFields
-        Dim as1(3) As String
-        as1(0) = _path
-        as1(1) = _size.ToString(CultureInfo.InvariantCulture)
-        as1(2) = If(_isFile, StringDecryptor.Decode("Äü¶ýÎ", 2), StringDecryptor.Decode("ÄÑÕØ¨·çÛ", 6))
-        as1(3) = _category
-        Return as1
+        Dim fields(3) As String
+        fields(0) = _path
+        fields(1) = _size.ToString(CultureInfo.InvariantCulture)
+        fields(2) = If(_isFile, StringDecryptor.Decode("Äü¶ýÎ", 2), StringDecryptor.Decode("ÄÑÕØ¨·çÛ", 6))
+        fields(3) = _category
+        Return fields
     End Function
 
     Public Function GetColumns() As ColumnHeader() Implements IFileItem.GetColumns
@@ -186,7 +185,7 @@ Public Class FileSystemItem
 
 #Region "Обработчики события MenuItem"
 
-    Private Sub OnOpenClick(A As Object, B As EventArgs)
+    Private Sub OnOpenClick(sender As Object, e As EventArgs)
         Try
             Process.Start(StringDecryptor.Decode("ÅÙÒ´çÜ¥±Í", 0), _path)
         Catch ex As Exception
@@ -194,7 +193,7 @@ Public Class FileSystemItem
         End Try
     End Sub
 
-    Private Sub OnShowClick(A As Object, B As EventArgs)
+    Private Sub OnShowClick(sender As Object, e As EventArgs)
         Try
             Process.Start(StringDecryptor.Decode("§BÏÑ", 7), StringDecryptor.Decode("©j", 1) & _path)
         Catch ex As Exception
@@ -202,7 +201,7 @@ Public Class FileSystemItem
         End Try
     End Sub
 
-    Private Sub OnCopyClick(A As Object, B As EventArgs)
+    Private Sub OnCopyClick(sender As Object, e As EventArgs)
         Clipboard.SetText(_path)
     End Sub
 

@@ -56,9 +56,9 @@ Module Program
         link.UseShellExecute = False
         Process.Start(link).WaitForExit()
         CleanerConfig.Initialize()
-        CleanerConfig.Options.BadFF.Add("*.tmp")
+        CleanerConfig.Options.BadFileMasks.Add("*.tmp")
         CleanerConfig.Options.BadShortcuts = True
-        CleanerConfig.Options.pustiePapki = True
+        CleanerConfig.Options.EmptyFolders = True
         Dim cleaner As New FileCleaner(args(0))
         AddHandler cleaner.ProgressChanged, Sub(s, item) Console.WriteLine("  {0} ({1} bytes, {2})", item.SourcePath, item.GetFields()(1), item.GetFields()(3))
         Console.WriteLine("Files the cleaner reports in {0}:", args(0))

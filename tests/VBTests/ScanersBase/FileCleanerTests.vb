@@ -68,9 +68,9 @@ Public Class FileCleanerTests
         CleanerConfig.Initialize()
         Assert.IsEmpty(Scan("scanroot"), "no rule chosen")
 
-        CleanerConfig.Options.BadFF.Add("*.tmp")
+        CleanerConfig.Options.BadFileMasks.Add("*.tmp")
         CleanerConfig.Options.BadShortcuts = True
-        CleanerConfig.Options.pustiePapki = True
+        CleanerConfig.Options.EmptyFolders = True
         Assert.AreEqual({"dead.lnk", "deep.tmp", "empty", "old.tmp"}, Scan("scanroot"))
 
         CleanerConfig.Options.SandBox = True
@@ -81,8 +81,8 @@ Public Class FileCleanerTests
     Public Sub FoldersUnderAProtectedPathArePassedOver()
         MakeOldTree("protectroot", "programs/a.tmp", "other/b.tmp")
         CleanerConfig.Initialize()
-        CleanerConfig.Options.BadFF.Add("*.tmp")
-        CleanerConfig.Options.badfilebadpapki.Add("programs")
+        CleanerConfig.Options.BadFileMasks.Add("*.tmp")
+        CleanerConfig.Options.SkippedPaths.Add("programs")
         Assert.AreEqual({"b.tmp"}, Scan("protectroot"))
     End Sub
 End Class

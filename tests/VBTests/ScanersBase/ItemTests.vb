@@ -37,7 +37,7 @@ Public Class FileSystemItemTests
         Assert.IsFalse(listed.Checked)
         listed.Selected = False
         Assert.IsFalse(file.IsVisible)
-        Assert.IsTrue(folder.IsFolder2)
+        Assert.IsTrue(folder.IsFolder)
     End Sub
 
     <Test, Apartment(ApartmentState.STA)>
@@ -108,7 +108,7 @@ Public Class DiskAndConfigTests
         Assert.IsFalse(CleanerConfig.Options.ScanLocalTemp)
         Assert.AreEqual({True, False, True, False}, {CleanerConfig.Options.ScanInternetCookies, CleanerConfig.Options.ScanEventLogs, CleanerConfig.Options.ScanDumpFiles, CleanerConfig.Options.ScanWindowsTemp})
         Assert.IsTrue(CleanerConfig.Options.ScanRecentFiles)
-        Assert.IsEmpty(CleanerConfig.Options.BadFF)
+        Assert.IsEmpty(CleanerConfig.Options.BadFileMasks)
         Assert.AreEqual(2, CleanerConfig.Options.ProtectedPaths.Count)
         Assert.IsTrue(CleanerConfig.Options.IsInitialized)
     End Sub

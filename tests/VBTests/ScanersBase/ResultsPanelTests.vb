@@ -15,7 +15,7 @@ Public Class ResultsPanelTests
     Public Sub PanelCollectsTheFindingsAndActsOnTheCheckedOnes()
         FileCleanerTests.MakeOldTree("panelroot", "a.tmp", "b.tmp")
         CleanerConfig.Initialize()
-        CleanerConfig.Options.BadFF.Add("*.tmp")
+        CleanerConfig.Options.BadFileMasks.Add("*.tmp")
         Dim appData As String = Directory.CreateDirectory("panelapp").FullName
         SavedListTests.ForgetUnselectedItems()
         FileCleanerTests.LinkBackslashName("panelroot")
@@ -53,7 +53,7 @@ Public Class ResultsPanelTests
             Assert.AreEqual(2, listed.Count)
 
             ' Left unchecked, a.tmp is remembered; checked, b.tmp leaves the list for the host to act on.
-            panel._items.Find(Function(i) i.FileName = "a.tmp").Description = False
+            panel._items.Find(Function(i) i.FileName = "a.tmp").Checked = False
             changes.Clear()
             action.PerformClick()
             Assert.AreEqual({"b.tmp-"}, changes)
@@ -68,8 +68,8 @@ Public Class ResultsPanelTests
             completed = False
             panel.BeginScan(True)
             PumpUntil(Function() completed)
-            Assert.IsFalse(panel._items.Find(Function(i) i.FileName = "a.tmp").Description)
-            Assert.IsTrue(panel._items.Find(Function(i) i.FileName = "b.tmp").Description)
+            Assert.IsFalse(panel._items.Find(Function(i) i.FileName = "a.tmp").Checked)
+            Assert.IsTrue(panel._items.Find(Function(i) i.FileName = "b.tmp").Checked)
         End Using
         SavedListTests.ForgetUnselectedItems()
     End Sub
