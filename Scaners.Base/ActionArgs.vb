@@ -1,18 +1,18 @@
 ''' <summary>
-''' One registry entry a scanner found, with the values AddEntry was given; ct marks it to be acted on.
+''' One registry entry a scanner found, with the values AddEntry was given; Checked marks it to be acted on.
 ''' </summary>
 Public Class ActionArgs
     Inherits EventArgs
 
-    Public ReadOnly p, r, pk, rk, v, vn As String
-    Public ct As Boolean
+    Public ReadOnly RootKeyName, KeyPath, ValueName, ValueData, Description, Tag As String
+    Public Checked As Boolean
 
-    Public Sub New(ByVal p As String, ByVal r As String, ByVal pk As String, ByVal rk As String, ByVal v As String, ByVal vn As String)
-        Me.p = p
-        Me.r = r
-        Me.pk = pk
-        Me.rk = rk
-        Me.v = v
-        Me.vn = vn
+    Public Sub New(ByVal rootKeyName As String, ByVal keyPath As String, ByVal valueName As String, ByVal valueData As String, ByVal description As String, ByVal tag As String)
+        Me.RootKeyName = rootKeyName
+        Me.KeyPath = keyPath
+        Me.ValueName = valueName
+        Me.ValueData = valueData
+        Me.Description = description
+        Me.Tag = tag
     End Sub
 End Class

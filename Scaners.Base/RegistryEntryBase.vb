@@ -10,7 +10,7 @@ Public MustInherit Class RegistryEntryBase
 #Region "Свойства"
     Protected _baseKeyName, _subKeyName As String
 
-    Public ReadOnly Property Finished As Integer
+    Public ReadOnly Property RefreshLimit As Integer
         Get
             If _refreshLimit = 0 Then
                 _refreshLimit = 20 + _random.Next(25) ' рандомизируем порог обновления
@@ -96,30 +96,30 @@ Public MustInherit Class RegistryEntryBase
     ''' <summary>
     '''     Создаёт и отдаёт объект-проверку
     ''' </summary>
-    Protected Sub AddEntry(p As String, r As String, pk As String, rk As String, v As String)
-        Me.AddEntry(p, r, pk, rk, v, Nothing)
+    Protected Sub AddEntry(rootKeyName As String, keyPath As String, valueName As String, valueData As String, description As String)
+        Me.AddEntry(rootKeyName, keyPath, valueName, valueData, description, Nothing)
     End Sub
 
     ''' <summary>
     '''     Создаёт и отдаёт объект-проверку
     ''' </summary>
-    Protected Sub AddEntry(p As String, r As String, pk As String, rk As String, v As String, vn As String)
+    Protected Sub AddEntry(rootKeyName As String, keyPath As String, valueName As String, valueData As String, description As String, tag As String)
         _entryCount += 1
-        If _entryCount > Finished Then ' Периодически будем обновлять базу исключений в сканере
+        If _entryCount > RefreshLimit Then ' Периодически будем обновлять базу исключений в сканере
             _entryCount = 0
             Throw New AbortException With {.StoppedByUser = True}
         End If
 
         ' Сформируем строку-проверку:
-        Dim tca As New ActionArgs(p, r, pk, rk, v, vn)
+        Dim entry As New ActionArgs(rootKeyName, keyPath, valueName, valueData, description, tag)
 
         ' Проверка на наличие разрешения без проверки на деактивацию
-        If ExclusionList.IsExcluded(p, r) Then Exit Sub
+        If ExclusionList.IsExcluded(rootKeyName, keyPath) Then Exit Sub
 
-        tca.ct = True
+        entry.Checked = True
 
         ' Добавим объект
-        ReportProgress(tca)
+        ReportProgress(entry)
     End Sub
 #End Region
 

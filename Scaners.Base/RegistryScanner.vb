@@ -6,12 +6,12 @@ Public Class RegistryScanner
 
 #Region "Основные методы"
 
-    Private Shared Function fileExist(ByVal a As String) As Boolean
+    Private Shared Function IsRegisteredClass(ByVal classId As String) As Boolean
         Dim exist As Boolean = False
         Try
-            If a = StringDecryptor.Decode("WWGBEN@", 3) Then Return True
+            If classId = StringDecryptor.Decode("WWGBEN@", 3) Then Return True
 
-            If Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 5) & a) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 4) & a) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 6) & a) Is Nothing Then
+            If Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 5) & classId) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 4) & classId) Is Nothing AndAlso Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 6) & classId) Is Nothing Then
                 Return False
             End If
 
@@ -26,17 +26,17 @@ Public Class RegistryScanner
     End Function
 
 
-    Private Sub EreaseLocalHotDeletion2017()
+    Private Sub ScanClassesRoot()
         Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 3))
 
 
         CheckCancelled()
         Try
 
-            Dim ClasessRoot As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 7))
-            If ClasessRoot Is Nothing Then Exit Sub
+            Dim classesKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 7))
+            If classesKey Is Nothing Then Exit Sub
 
-            Dim basekey As String() = ClasessRoot.GetSubKeyNames()
+            Dim basekey As String() = classesKey.GetSubKeyNames()
 
 
             For n As Integer = 0 To basekey.Length - 1
@@ -47,7 +47,7 @@ Public Class RegistryScanner
                 CheckCancelled()
                 Try
 
-                    CLSID(_baseKeyName, StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
+                    ScanClassKeys(_baseKeyName, StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
 
                     CheckCancelled()
                 Catch ex As AbortException
@@ -80,7 +80,7 @@ Public Class RegistryScanner
 
                 CheckCancelled()
                 Try
-                    _In_FileExts_CLSID(StringDecryptor.Decode("WWGBEN@", 8) & _baseKeyName)
+                    ScanFileExtKeys(StringDecryptor.Decode("WWGBEN@", 8) & _baseKeyName)
                     CheckCancelled()
                 Catch ex As AbortException
                     Throw
@@ -111,7 +111,7 @@ Public Class RegistryScanner
 
                 CheckCancelled()
                 Try
-                    HKeyClassesRoot(StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
+                    ScanTypeKeys(StringDecryptor.Decode("WWGBEN@", 4) & _baseKeyName)
 
                     CheckCancelled()
                 Catch ex As AbortException
@@ -132,7 +132,7 @@ Public Class RegistryScanner
     End Sub
 
 
-    Private Sub CheckerAdd(ByVal Name As String, ByVal Path As String)
+    Private Sub CheckClassKey(ByVal Name As String, ByVal Path As String)
 
         Try
             Dim val As String
@@ -151,7 +151,7 @@ Public Class RegistryScanner
                     If val <> "" Then
 
                         If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 5)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 6)) Then
-                            If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4) & Name, "", val, StringDecryptor.Decode("WWGBEN@", 7), StringDecryptor.Decode("WWGBEN@", 4))
+                            If Not RegistryScanner.IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4) & Name, "", val, StringDecryptor.Decode("WWGBEN@", 7), StringDecryptor.Decode("WWGBEN@", 4))
 
                         ElseIf StartupPathChecker.IsUnsafeStartupPath(val) Then
                             AddEntry(StringDecryptor.Decode("WWGBEN@", 8), StringDecryptor.Decode("WWGBEN@", 1) & Name, "", val, StringDecryptor.Decode("WWGBEN@", 6), StringDecryptor.Decode("WWGBEN@", 0))
@@ -182,7 +182,7 @@ Public Class RegistryScanner
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", "", StringDecryptor.Decode("WWGBEN@", 4), StringDecryptor.Decode("WWGBEN@", 4))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
-                        If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 8))
+                        If Not RegistryScanner.IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 8))
                     Else
                         Try
                             If Registry.ClassesRoot.OpenSubKey(val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 2), Path, "", val, StringDecryptor.Decode("WWGBEN@", 5), StringDecryptor.Decode("WWGBEN@", 4))
@@ -212,7 +212,7 @@ Public Class RegistryScanner
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 0), Path, "", "", StringDecryptor.Decode("WWGBEN@", 3), StringDecryptor.Decode("WWGBEN@", 3))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 7)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 7)) Then
-                        If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 1))
+                        If Not RegistryScanner.IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 1), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 1))
                     Else
                         Try
                             If Registry.ClassesRoot.OpenSubKey(val, False) Is Nothing Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 7), StringDecryptor.Decode("WWGBEN@", 0))
@@ -244,7 +244,7 @@ Public Class RegistryScanner
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", "", Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 0), 2209), 2209), StringDecryptor.Decode("WWGBEN@", 8))
                     Else
                         If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 6)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 0)) Then
-                            If Not RegistryScanner.fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 0))
+                            If Not RegistryScanner.IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, StringDecryptor.Decode("WWGBEN@", 1), StringDecryptor.Decode("WWGBEN@", 0))
                         End If
                     End If
 
@@ -340,7 +340,7 @@ Public Class RegistryScanner
                     Else
 
                         If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 0)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 8)) Then
-                            If Not fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 7), 2216), StringDecryptor.Decode("WWGBEN@", 3))
+                            If Not IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 7), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 7), 2216), StringDecryptor.Decode("WWGBEN@", 3))
                         End If
 
                     End If
@@ -366,7 +366,7 @@ Public Class RegistryScanner
                     Else
 
                         If val.StartsWith(StringDecryptor.Decode("WWGBEN@", 8)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 4)) Then
-                            If Not fileExist(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2218), 2218), StringDecryptor.Decode("WWGBEN@", 3))
+                            If Not IsRegisteredClass(val) Then AddEntry(StringDecryptor.Decode("WWGBEN@", 6), Path, "", val, Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 5), 2218), 2218), StringDecryptor.Decode("WWGBEN@", 3))
                         ElseIf StartupPathChecker.IsUnsafeStartupPath(val) Then
                             AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", val, Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 7), 2218), 2218), StringDecryptor.Decode("WWGBEN@", 3))
                         End If
@@ -388,17 +388,17 @@ Public Class RegistryScanner
 
     End Sub
 
-    Private Sub CLSID(ByVal Name As String, ByVal Path As String)
+    Private Sub ScanClassKeys(ByVal Name As String, ByVal Path As String)
 
         Try
-            Dim InprocServer32 As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path)
-            If InprocServer32 Is Nothing Then Exit Sub
+            Dim classKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path)
+            If classKey Is Nothing Then Exit Sub
 
 
-            For Each V As String In InprocServer32.GetSubKeyNames
+            For Each subKeyName As String In classKey.GetSubKeyNames
                 Try
-                    CheckerAdd(Name, Path & StringDecryptor.Decode("WWGBEN@", 3) & V)
-                    CLSID(Name, Path & StringDecryptor.Decode("WWGBEN@", 2) & V)
+                    CheckClassKey(Name, Path & StringDecryptor.Decode("WWGBEN@", 3) & subKeyName)
+                    ScanClassKeys(Name, Path & StringDecryptor.Decode("WWGBEN@", 2) & subKeyName)
                     Me.CheckCancelled()
                 Catch ex As AbortException
                     Throw
@@ -406,7 +406,7 @@ Public Class RegistryScanner
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
-            InprocServer32.Close()
+            classKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -415,7 +415,7 @@ Public Class RegistryScanner
 
     End Sub
 
-    Private Sub CheckerType(ByVal Path As String)
+    Private Sub CheckTypeKey(ByVal Path As String)
         Try
 
             Dim val As String
@@ -449,7 +449,7 @@ Public Class RegistryScanner
                     If val = "" Then
                         AddEntry(StringDecryptor.Decode("WWGBEN@", 4), Path, "", "", Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 3), 2220), StringDecryptor.Decode("WWGBEN@", 3))
                     ElseIf val.StartsWith(StringDecryptor.Decode("WWGBEN@", 2)) AndAlso val.EndsWith(StringDecryptor.Decode("WWGBEN@", 3)) Then
-                        If Not fileExist(val) Then
+                        If Not IsRegisteredClass(val) Then
                             AddEntry(StringDecryptor.Decode("WWGBEN@", 3), Path, "", val, Localizator.SG.Tr(StringDecryptor.Decode("WWGBEN@", 4), 2221), StringDecryptor.Decode("WWGBEN@", 8))
                         End If
                     End If
@@ -464,20 +464,20 @@ Public Class RegistryScanner
         End Try
     End Sub
 
-    Private Sub HKeyClassesRoot(ByVal Path As String)
+    Private Sub ScanTypeKeys(ByVal Path As String)
         Try
             Try
 
-                Dim HKeyClasses As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
-                If HKeyClasses Is Nothing Then Exit Sub
+                Dim typeKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(Path, False)
+                If typeKey Is Nothing Then Exit Sub
 
 
-                For Each HKey As String In HKeyClasses.GetSubKeyNames
-                    CheckerType(Path & StringDecryptor.Decode("WWGBEN@", 2) & HKey)
-                    HKeyClassesRoot(Path & StringDecryptor.Decode("WWGBEN@", 5) & HKey)
+                For Each subKeyName As String In typeKey.GetSubKeyNames
+                    CheckTypeKey(Path & StringDecryptor.Decode("WWGBEN@", 2) & subKeyName)
+                    ScanTypeKeys(Path & StringDecryptor.Decode("WWGBEN@", 5) & subKeyName)
                     Me.CheckCancelled()
                 Next
-                HKeyClasses.Close()
+                typeKey.Close()
             Catch ex As AbortException
                 Throw
             Catch ex As Exception
@@ -490,7 +490,7 @@ Public Class RegistryScanner
         End Try
     End Sub
 
-    Private Sub FileExts(ByVal Path As String)
+    Private Sub CheckFileExtKey(ByVal Path As String)
         Try
 
             Dim val As String
@@ -534,7 +534,7 @@ Public Class RegistryScanner
         End Try
     End Sub
 
-    Private Sub _In_FileExts_CLSID(ByVal Path As String)
+    Private Sub ScanFileExtKeys(ByVal Path As String)
 
         Try
 
@@ -543,8 +543,8 @@ Public Class RegistryScanner
 
 
             For Each AllFileExtension As String In AllFileExtensions.GetSubKeyNames
-                FileExts(Path & StringDecryptor.Decode("WWGBEN@", 4) & AllFileExtension)
-                _In_FileExts_CLSID(Path & StringDecryptor.Decode("WWGBEN@", 7) & AllFileExtension)
+                CheckFileExtKey(Path & StringDecryptor.Decode("WWGBEN@", 4) & AllFileExtension)
+                ScanFileExtKeys(Path & StringDecryptor.Decode("WWGBEN@", 7) & AllFileExtension)
                 Me.CheckCancelled()
             Next
             AllFileExtensions.Close()
@@ -560,7 +560,7 @@ Public Class RegistryScanner
 #End Region
 
     Protected Overrides Sub Execute()
-        EreaseLocalHotDeletion2017()
+        ScanClassesRoot()
     End Sub
 
     Public Sub New()

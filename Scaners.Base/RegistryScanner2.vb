@@ -3,12 +3,12 @@ Imports Microsoft.VisualBasic
 
 Public Class RegistryScanner2
     Inherits RegistryEntryBase
-    Private foundAny As Boolean = True
+    Private allEmpty As Boolean = True
     Private Sub CheckKey(ByVal rootKey As Microsoft.Win32.RegistryKey, ByVal keyPath As String)
         Try
             CheckCancelled()
             Me.SetStatus(StringDecryptor.Decode("ۦە۳ۚۚ۬", 4) & keyPath)
-            foundAny = foundAny And IsEmptyKeyStrict(rootKey, keyPath)
+            allEmpty = allEmpty And IsEmptyKeyStrict(rootKey, keyPath)
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -59,10 +59,10 @@ Public Class RegistryScanner2
                 If (_baseKeyName.ToLower <> StringDecryptor.Decode("۾ۧۙۡۘۖۜۘۘ۲ۧ۴۲ۢۚۚۚۥۢۙۡۗۙۘۛۢۘۥۖۡۙۙۚۥۖۛۘ", 0) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("۳۪ۧۢۤۦۜۘۜۜۙۿۧۚۨۢۘ۲ۖۘۮ", 3) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("۱ۖۜۦۘۘۢۘۗۥ۱ۻۡۢۘۛۗۚۛۦۘۦ۰۪ۛۗۚۥۘۥۥۘۡۘۖۘۢۡ۲۴ۗۢۚ۴ۙ۱۲۹", 3) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("", 0)) Then
                     Me.CheckKey(Microsoft.Win32.Registry.LocalMachine, StringDecryptor.Decode("ۘۗۚۘۗۦۖۙ۾۽ۘۨۜۙۘۚۖۘۚۖۘۚۡۙۥۘۘۙۘۘۜۧۘۥۘۙۘۘۘۛۜۡۜۖ", 0) + _baseKeyName)
                     Me.ScanSubKeys(Microsoft.Win32.Registry.LocalMachine, StringDecryptor.Decode("۬۽۴۬ۘۘۛۘۛۦ۪ۘۤۢۜۦۣۖۗۘۘۛۙۘۙۛۘۛۧۙۖۙۘ", 2) + _baseKeyName)
-                    If foundAny Then
+                    If allEmpty Then
                         Me.AddEntry(StringDecryptor.Decode("ۡۙۖۢ۴۹", 4), StringDecryptor.Decode("۫ۘ۽ۢۥۘ", 1) + _baseKeyName, "", "", StringDecryptor.Decode("۾۽۲۽۽۹۫ۘۥۘۜۚۙۥ۪۬ۛۙۘۤۖۗۗۘ۹ۧۘۗۗۢۖۥ۪ۙۢۚۜۤۘۗۙۜۖۖ۹۪ۙۗۙ۸ۥۖۘۚۗۘۘۗۗۘۥۡۘ", 5))
                     End If
-                    foundAny = True
+                    allEmpty = True
                 End If
                 i += 1
             Loop
@@ -85,10 +85,10 @@ Public Class RegistryScanner2
                 If (_baseKeyName.ToLower <> StringDecryptor.Decode("ۧۙۜۧۙۢۘ", 6) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("ۿۧۙۨۢۤۧۦ۪۴۱۹۶۪ۘۘۜۙۘۤۘۧۘ۸۲۶۴۽۰۸ۨۘ", 0) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("۰۰ۚۙۨۛۖۘ", 6) AndAlso _baseKeyName.ToLower <> StringDecryptor.Decode("ۡ۲ۦۜۘۨۢۘۨ۹ۘۦۜۨۨۥۛۚ۸۪ۜۗۛۡۘۘۢۙ۰۰", 3)) Then
                     Me.CheckKey(Microsoft.Win32.Registry.CurrentUser, StringDecryptor.Decode("ۨۚ۳ۤۖۦۗۚ", 4) + _baseKeyName)
                     Me.ScanSubKeys(Microsoft.Win32.Registry.CurrentUser, StringDecryptor.Decode("ۛۧۜۨۨۗۘۥۖۙۜ۳۴ۙۜ۳۱۽ۥۨۚۗۡۜۦ۪ۜۚۙۨۜۛ۱۶ۘۘۘ۝", 0) & _baseKeyName)
-                    If foundAny Then
+                    If allEmpty Then
                         Me.AddEntry(StringDecryptor.Decode("ۢ۳۴۲۰۹۱۲ۘۘ۬ۘۗۚ۫۬ۙۨۘۦۚۚۤۘۢۙۗۥۨۘۘۨۘۤۛۡۚۛ۴ۡ۳۹ۦۘۖ۶۹ۘۡۚۥۗۥۗۘۤۛۘۤۘۘۥۚۛۡۥ", 0), StringDecryptor.Decode("۰۾۾۬ۘۘۚۗۗۘۨۘۘۡۖۙۤۦۨ۬ۙۨۜۘۨۤ۫۸ۤ۳ۘۘۜۥۘۘۡ۰۰۽ۖۘۘۤۘۘ۳ۜۦۢۨ۴ۗ۰۸۹", 0) & _baseKeyName, "", "", StringDecryptor.Decode("۪ۤۙۢۘۡ۬۫۱ۘ۱۹۽۪۳ۘ۹۝۝ۘۘۘۜۜۖۜۜۘۜۥۗۨۘ۸۲۹ۛۨ۳ۘۖۘۘۘۖۚۛۜۡۜ", 1))
                     End If
-                    foundAny = True
+                    allEmpty = True
                 End If
                 i += 1
             Loop

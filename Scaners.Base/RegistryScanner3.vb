@@ -3,13 +3,13 @@ Imports System.Text.RegularExpressions
 
 Public Class RegistryScanner3
     Inherits RegistryEntryBase
-    Private df As Boolean = True
+    Private allEmpty As Boolean = True
 
     Private Shared Function DecodeValueName(ByVal value As String) As String
         Try
             Dim result As String = ""
             For Each ch As Char In value
-                If Not ReportProgress(ch) Then
+                If Not IsKeptChar(ch) Then
                     result &= Rot13(ch)
                 Else
                     result &= ch
@@ -24,7 +24,7 @@ Public Class RegistryScanner3
         Return ""
     End Function
 
-    Public Shared Overloads Function ReportProgress(ByVal ch As Char) As Boolean
+    Public Shared Function IsKeptChar(ByVal ch As Char) As Boolean
         Try
             If IsTrackedChar(ch) OrElse IsSeparatorChar(ch) Then
                 Return True
@@ -144,7 +144,7 @@ Public Class RegistryScanner3
 
     Private Sub CheckStrictEmpty(ByVal regKey As RegistryKey, ByVal keyPath As String)
         Try
-            df = df And MyBase.IsEmptyKeyStrict(regKey, keyPath)
+            allEmpty = allEmpty And MyBase.IsEmptyKeyStrict(regKey, keyPath)
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -276,10 +276,10 @@ Public Class RegistryScanner3
                     CheckStrictEmpty(Registry.LocalMachine, StringDecryptor.Decode("@X]`Z~uqu|o~u]`Z~xeoYm}i}]{t|{q~r]", 6) & _baseKeyName)
                     CheckStrictEmptyRecursive(Registry.LocalMachine, StringDecryptor.Decode("@X{uq{ur1_^^Wt|_^^Xt~er{qu\]Z`s{tr]", 8) & _baseKeyName)
 
-                    If df Then
+                    If allEmpty Then
                         MyBase.AddEntry(StringDecryptor.Decode("SR~n}'qpt'", 7), StringDecryptor.Decode("@X{+Y{quuq-\j|~l{o|}iqn~]{t|{q~r]", 3) & _baseKeyName, "", "", Localizator.SG.Tr(StringDecryptor.Decode("GhcghfxdDloel'qpt'llqwltWh|'loehx'}}'cxxe~i'}v'v'blq}Wtchlf_'iqnaWh|", 7), 2226), StringDecryptor.Decode("s{`", 2))
                     End If
-                    df = True
+                    allEmpty = True
                 Next
             End If
         Catch ex As AbortException

@@ -47,7 +47,7 @@ Module Program
 
         ExclusionList.Load(appData)
         Dim scanner As New StartupEntryScanner()
-        AddHandler scanner.ProgressChanged, Sub(s, e) Console.WriteLine("  startup entry {0} = ""{1}""", e.pk, e.rk)
+        AddHandler scanner.ProgressChanged, Sub(s, e) Console.WriteLine("  startup entry {0} = ""{1}""", e.ValueName, e.ValueData)
         Console.WriteLine("Startup entries the registry scanner reports:")
         scanner.Run(False)
 

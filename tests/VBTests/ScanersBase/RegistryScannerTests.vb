@@ -31,7 +31,7 @@ Public Class RegistryScannerTests
     End Function
 
     Private Shared Function ValueNames(ByVal result As ScanResult) As String()
-        Return result.Entries.ConvertAll(Function(e) e.pk).ToArray()
+        Return result.Entries.ConvertAll(Function(e) e.ValueName).ToArray()
     End Function
 
     <SetUp>
@@ -52,10 +52,10 @@ Public Class RegistryScannerTests
         ' The two startup lists it reads are both hidden key names that open the same key here.
         Dim found As ScanResult = Scan(New StartupEntryScanner())
         Assert.AreEqual({"orphan", "orphan"}, ValueNames(found))
-        Assert.IsTrue(found.Entries.TrueForAll(Function(e) e.ct AndAlso e.rk = ""))
+        Assert.IsTrue(found.Entries.TrueForAll(Function(e) e.Checked AndAlso e.ValueData = ""))
 
         For Each entry As ActionArgs In found.Entries
-            ExclusionList.AddExclusion(entry.p, entry.r)
+            ExclusionList.AddExclusion(entry.RootKeyName, entry.KeyPath)
         Next
         Assert.IsEmpty(Scan(New StartupEntryScanner()).Entries)
     End Sub
@@ -67,7 +67,7 @@ Public Class RegistryScannerTests
         Registry.LocalMachine.SetValue("text", "abc")
         Dim found As ScanResult = Scan(New ZeroValueScanner())
         Assert.AreEqual({"zero"}, ValueNames(found))
-        Assert.AreEqual("0", found.Entries(0).rk)
+        Assert.AreEqual("0", found.Entries(0).ValueData)
     End Sub
 
     <Test>
@@ -97,7 +97,7 @@ Public Class RegistryScannerTests
         Registry.ClassesRoot.CreateSubKey(D("WWGBEN@", 4) & "mytype" & D("WWGBEN@", 2) & handler)
         Dim found As ScanResult = Scan(New RegistryScanner())
         Assert.AreEqual(1, found.Entries.Count)
-        Assert.AreEqual(D("WWGBEN@", 4) & "mytype" & D("WWGBEN@", 2) & handler, found.Entries(0).r)
+        Assert.AreEqual(D("WWGBEN@", 4) & "mytype" & D("WWGBEN@", 2) & handler, found.Entries(0).KeyPath)
     End Sub
 
     <Test>
@@ -116,7 +116,7 @@ Public Class RegistryScannerTests
         Registry.LocalMachine.CreateSubKey(D("@X]`Z~uqu|o~u]`Z~xeoYm}i}]{t|{q~r]", 6) & "gone")
         Dim found As ScanResult = Scan(New RegistryScanner3())
         Assert.AreEqual(1, found.Entries.Count)
-        StringAssert.EndsWith("gone", found.Entries(0).r)
+        StringAssert.EndsWith("gone", found.Entries(0).KeyPath)
 
         Registry.LocalMachine.CreateSubKey(D("@X]`Z~uqu|o~u]`Z~xeoYm}i}]{t|{q~r]", 6) & "gone").SetValue("DisplayName", "Gone")
         Assert.IsEmpty(Scan(New RegistryScanner3()).Entries)
