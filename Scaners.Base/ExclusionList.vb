@@ -44,12 +44,12 @@ Public Module ExclusionList
     Public Sub Load(folder As String)
         Try
             If _items IsNot Nothing Then Exit Sub
-            Dim tf As String = folder & "\"c & StringDecryptor.Decode("Øé­Û¿­j", 2)
-            If File.Exists(tf) Then
-                Using sr As New StreamReader(tf)
-                    Dim ns As String = sr.ReadToEnd
+            Dim filePath As String = folder & "\"c & StringDecryptor.Decode("Øé­Û¿­j", 2)
+            If File.Exists(filePath) Then
+                Using sr As New StreamReader(filePath)
+                    Dim content As String = sr.ReadToEnd
 
-                    _items = CType(BinarySerializer.Deserialize(ns), List(Of String))
+                    _items = CType(BinarySerializer.Deserialize(content), List(Of String))
                 End Using
             Else
                 _items = New List(Of String)

@@ -499,7 +499,7 @@ Public Class FileCleaner
                             Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
                         Else
                             If CleanerConfig.Options.EmptyFiles = True Then
-                                If Math.Abs(CDbl(CleanerConfig.PathInspector.GetFileSize(fileName)) - 0) < 0.01 _
+                                If CleanerConfig.PathInspector.GetFileSize(fileName) = 0 _
                                     AndAlso (InStr(fileName.ToLower,
                                                    StringDecryptor.Decode("", 2)) = 0) Then
 

@@ -122,9 +122,9 @@ Public Class RegistryScanner3
     Private Sub CheckEmptyKeysRecursive(ByVal regKey As RegistryKey, ByVal keyPath As String)
         Try
             If regKey Is Nothing Then Return
-            Dim fRKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
-            If fRKey Is Nothing Then Return
-            For Each str As String In fRKey.GetSubKeyNames
+            Dim subKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
+            If subKey Is Nothing Then Return
+            For Each str As String In subKey.GetSubKeyNames
                 Try
                     CheckEmptyKey(regKey, keyPath & StringDecryptor.Decode("v", 8) & str)
                     CheckEmptyKeysRecursive(regKey, keyPath & StringDecryptor.Decode("'", 2) & str)
@@ -134,7 +134,7 @@ Public Class RegistryScanner3
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
-            fRKey.Close()
+            subKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception
@@ -155,9 +155,9 @@ Public Class RegistryScanner3
     Private Sub CheckStrictEmptyRecursive(ByVal regKey As RegistryKey, ByVal keyPath As String)
         Try
             If regKey Is Nothing Then Return
-            Dim fRKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
-            If fRKey Is Nothing Then Return
-            For Each str As String In fRKey.GetSubKeyNames
+            Dim subKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
+            If subKey Is Nothing Then Return
+            For Each str As String In subKey.GetSubKeyNames
                 Try
                     CheckStrictEmpty(regKey, keyPath & StringDecryptor.Decode("v", 8) & str)
                     CheckStrictEmptyRecursive(regKey, keyPath & StringDecryptor.Decode("u", 7) & str)
@@ -167,7 +167,7 @@ Public Class RegistryScanner3
                     ErrorLogger.Suppress(ex)
                 End Try
             Next
-            fRKey.Close()
+            subKey.Close()
         Catch ex As AbortException
             Throw
         Catch ex As Exception

@@ -16,7 +16,7 @@ Public Class UnselectedItems
 
 	Public Shared Function GetInstance(ByVal appDataDir As String) As UnselectedItems
 		If instance Is Nothing Then
-			If Not OpenExls(appDataDir) Then instance = New UnselectedItems(appDataDir)
+			If Not TryLoad(appDataDir) Then instance = New UnselectedItems(appDataDir)
 		End If
 
 		Return instance
@@ -41,7 +41,7 @@ Public Class UnselectedItems
 		Return types(path)
 	End Function
 
-	Private Shared Function OpenExls(ByVal appDataDir As String) As Boolean
+	Private Shared Function TryLoad(ByVal appDataDir As String) As Boolean
 		Try
 			If Not File.Exists(appDataDir & FILE_NAME) Then Return False
 			Using reader As StreamReader = New StreamReader(appDataDir & FILE_NAME)

@@ -23,7 +23,7 @@ Public Class ZeroValueScanner
                             AddEntry(StringDecryptor.Decode("", 3), StringDecryptor.Decode("", 4), _baseKeyName, _subKeyName, _
                                      Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("", 1), 2228), 2228), StringDecryptor.Decode("", 6))
                         ElseIf CDbl(_subKeyName) = 0 Then
-                            AddEntry(StringDecryptor.Decode("", 7), StringDecryptor.Decode("", 4), _baseKeyName, CStr(0), _
+                            AddEntry(StringDecryptor.Decode("", 7), StringDecryptor.Decode("", 4), _baseKeyName, "0", _
                                      Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("", 6), 2228), 2228), StringDecryptor.Decode("", 6))
                         End If
                     Catch ex As AbortException
