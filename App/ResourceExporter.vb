@@ -57,7 +57,7 @@ Public Class ResourceExportLauncherC
 	End Property
 
 	Public Sub Launch() Implements IProgramsLauncher.Launch
-		ResourceExporter.ExportTertiaryResource()
+		ResourceExporter.ExportEnableDefrag()
 	End Sub
 
 	Public ReadOnly Property Description() As String Implements IProgramsLauncher.Description
@@ -76,7 +76,7 @@ Public Class ResourceExportLauncherA
 	End Property
 
 	Public Sub Launch() Implements IProgramsLauncher.Launch
-		ResourceExporter.ExportPrimaryResource()
+		ResourceExporter.ExportDisableDefrag()
 	End Sub
 
 	Public ReadOnly Property Description() As String Implements IProgramsLauncher.Description
@@ -95,7 +95,7 @@ Public Class ResourceExportLauncherB
 	End Property
 
 	Public Sub Launch() Implements IProgramsLauncher.Launch
-		ResourceExporter.ExportSecondaryResource()
+		ResourceExporter.ExportDisableDefragStat()
 	End Sub
 
 	Public ReadOnly Property Description() As String Implements IProgramsLauncher.Description
@@ -106,24 +106,24 @@ Public Class ResourceExportLauncherB
 End Class
 
 Public Module ResourceExporter
-	Public Sub ExportPrimaryResource()
-		LaunchBat("Disable\", Localizator.SG.Tr("Disable defrag", 1247))
+	Public Sub ExportDisableDefrag()
+		ExportBat("Disable\", Localizator.SG.Tr("Disable defrag", 1247))
 	End Sub
 
-	Public Sub ExportSecondaryResource()
-		LaunchBat("DisableStat\", Localizator.SG.Tr("Disable defrag stat", 1589))
+	Public Sub ExportDisableDefragStat()
+		ExportBat("DisableStat\", Localizator.SG.Tr("Disable defrag stat", 1589))
 	End Sub
 
-	Public Sub ExportTertiaryResource()
-		LaunchBat("Set\", Localizator.SG.Tr("Enable defrag", 1590))
+	Public Sub ExportEnableDefrag()
+		ExportBat("Set\", Localizator.SG.Tr("Enable defrag", 1590))
 	End Sub
 
-	Private Sub LaunchBat(folderName$, logName$)
+	Private Sub ExportBat(folderName$, fileName$)
 		Dim ResName$ = String.Format("Tweaks.{0}.bat", folderName)
-		Dim d$ = FileIO.SpecialDirectories.Desktop
+		Dim desktop$ = FileIO.SpecialDirectories.Desktop
 		Dim asm = System.Reflection.Assembly.GetAssembly(GetType(ResourceExporter))
 		Using stream = asm.GetManifestResourceStream(ResName)
-			Using fs As New IO.FileStream(String.Format("{0}\{1}.bat", d, logName), IO.FileMode.Create)
+			Using fs As New IO.FileStream(String.Format("{0}\{1}.bat", desktop, fileName), IO.FileMode.Create)
 				Dim length As Long = stream.Length
 				Dim data As Byte() = New Byte(System.Convert.ToInt32(length - 1)) {}
 				stream.Read(data, 0, System.Convert.ToInt32(length))

@@ -6,7 +6,7 @@ Friend Class ShellNotifier
     End Sub
 
     Public Shared Sub NotifyAssociationChanged()
-        SHChangeNotify(&H8000000UI, 0UI, IntPtr.Zero, IntPtr.Zero)
+        SHChangeNotify(ShellChangeEvent.AssociationChanged, ChangeNotifyFlags.IdList, IntPtr.Zero, IntPtr.Zero)
     End Sub
 
     Public Enum ShellChangeEvent As UInteger

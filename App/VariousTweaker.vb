@@ -224,10 +224,10 @@ Public Class FileDialogLauncher
             ofdExe.Filter = String.Format(Localizator.SG.Tr("Programs (*.exe)|*.exe|*.*|*.*", 2247), m_Program)
             ofdExe.InitialDirectory = m_sSystemPath
             If ofdExe.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                Dim sShortcutPath As String = ofdExe.FileName
-                If Not System.IO.File.Exists(sShortcutPath) Then _
-                 Throw New System.Exception(String.Format(Localizator.SG.Tr("System cannot find the file ""{0}""", 2248), sShortcutPath))
-                Process.Start(sShortcutPath)
+                Dim sProgramPath As String = ofdExe.FileName
+                If Not System.IO.File.Exists(sProgramPath) Then _
+                 Throw New System.Exception(String.Format(Localizator.SG.Tr("System cannot find the file ""{0}""", 2248), sProgramPath))
+                Process.Start(sProgramPath)
             End If
         Catch ex As Exception
             Throw New System.Exception(Localizator.SG.Tr("Failed to launch Create Shortcut Wizard:", 2249) & ex.Message)

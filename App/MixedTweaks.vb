@@ -192,7 +192,7 @@ Public Class TimerIntervalSelector
     End Property
 
 
-    Public ReadOnly Property DefaultInterval As Integer Implements Interfaces.IIntervalSelecter.Step
+    Public ReadOnly Property IntervalStep As Integer Implements Interfaces.IIntervalSelecter.Step
         Get
             Return 2000
         End Get
