@@ -80,17 +80,17 @@ Public Class SystemToolLauncher
         Dim windir = System.Environment.SystemDirectory
         ' The parent of the System folder, so "C:\Windows\System32" gives "C:\Windows". The
         ' regedit and Speech paths below are built from this value, not from Program Files.
-        Dim progfiles = Directory.GetParent(Environment.GetFolderPath(Environment.SpecialFolder.System)).ToString()
+        Dim windowsDir = Directory.GetParent(Environment.GetFolderPath(Environment.SpecialFolder.System)).ToString()
         ' Entries for files that are not on this machine come back as Nothing and are removed by
         ' SortInstruments. Entries whose last argument is True keep their own path only for the
         ' existence check and the icon; the argument string is what cmd.exe receives.
         Dim l_arInstruments() As Interfaces.IProgramsLauncherIcon = { _
                 TryCreate(windir & "\perfmon.msc", Localizator.SG.Tr("Reliability and Perf. Monitor", 2429), "", Localizator.SG.Tr("Examines how programs you run affect your computer's performance, both in real" & vbNewLine & "time and by collecting log data for later analysis.", 2430), False), _
                 TryCreate(windir & "\control.exe", Localizator.SG.Tr("Ease of Access Center", 2431), "/name Microsoft.EaseOfAccessCenter", Localizator.SG.Tr("Make your computer easier to use.", 2432), False), _
-                TryCreate(progfiles & "\Speech\Common\sapisvr.exe", Localizator.SG.Tr("Speech Recognition", 2433), "-SpeechUX", Localizator.SG.Tr("Speech Recognition allows you to control your computer by voice.", 2434), False), _
+                TryCreate(windowsDir & "\Speech\Common\sapisvr.exe", Localizator.SG.Tr("Speech Recognition", 2433), "-SpeechUX", Localizator.SG.Tr("Speech Recognition allows you to control your computer by voice.", 2434), False), _
                 TryCreate(windir & "\taskschd.msc", Localizator.SG.Tr("Task Scheduler", 2172), " /s", Localizator.SG.Tr("Schedule computer tasks to run automatically.", 2435), False), _
                 TryCreate(windir & "\taskmgr.exe", Localizator.SG.Tr("Task Manager", 2171), "", Localizator.SG.Tr("Shows you the programs, processes, and services that are currently running on" & vbNewLine & "your computer.", 2436), False), _
-                TryCreate(progfiles & "\regedit.exe", Localizator.SG.Tr("Registry Editor", 2132), "", Localizator.SG.Tr("Registry Editor is an advanced tool for viewing and changing settings in your" & vbNewLine & "system registry.", 2437), False), _
+                TryCreate(windowsDir & "\regedit.exe", Localizator.SG.Tr("Registry Editor", 2132), "", Localizator.SG.Tr("Registry Editor is an advanced tool for viewing and changing settings in your" & vbNewLine & "system registry.", 2437), False), _
                 TryCreate(windir & "\dxdiag.exe", Localizator.SG.Tr("DirectX Diagnostic Tool", 2438), "", Localizator.SG.Tr("The Microsoft DirectX Diagnostic Tool enables you to test sound and graphics" & vbNewLine & "output and Microsoft DirectPlay service providers.", 2439), False), _
                 TryCreate(windir & "\msconfig.exe", Localizator.SG.Tr("System Configuration Utility", 2440), "", Localizator.SG.Tr("System Configuration Utility automates the routine troubleshooting steps that" & vbNewLine & "Microsoft Product Support Services technicians use when diagnosing Windows" & vbNewLine & "configuration issues.", 2441), False), _
                 TryCreate(windir & "\sysedit.exe", Localizator.SG.Tr("System Configuration Editor", 2442), "", Localizator.SG.Tr("Edits AUTOEXEC.BAT, CONFIG.SYS, WIN.INI, SYSTEM.INI.", 2443), False), _
