@@ -60,17 +60,17 @@ Public Class FileCleaner
             prog = Environment.GetEnvironmentVariable("Programfiles")
 
             prog = prog & "\Xsoft"
-            Checkpath(prog, StringDecryptor.Decode("", 3))
+            CheckFolder(prog, StringDecryptor.Decode("", 3))
         End If
 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Microsoft\Active Setup\Installed Components") Then
             System.Console.WriteLine(StringDecryptor.Decode("", 5))
 
             prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Active Setup\Installed Components\{22d6f312-b0f6-11d0-94ab-0080c74c7e95}", "Installer", "НЕНАШЕЛ"), String)
-            Checkpath(prog, "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Active Setup\Installed Components\{22d6f312-b0f6-11d0-94ab-0080c74c7e95}")
+            CheckFolder(prog, "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Active Setup\Installed Components\{22d6f312-b0f6-11d0-94ab-0080c74c7e95}")
 
             prog = DirectCast(Microsoft.Win32.Registry.GetValue(StringDecryptor.Decode("", 3), StringDecryptor.Decode("", 8), StringDecryptor.Decode("", 1)), String)
-            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 1115, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 1115, New Object() {}))
         End If
 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Service") Then
@@ -79,26 +79,26 @@ Public Class FileCleaner
             prog = Environment.GetEnvironmentVariable("Programfiles")
 
             prog = prog & "\Service"
-            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 6), 2194, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 6), 2194, New Object() {}))
 
             '' Папки программ на диске корня
             If prog(0) <> Me.rootPath(0) Then
-                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 7), Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2194, New Object() {}))
-                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 5), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
-                Checkpath(Me.rootPath(0) & StringDecryptor.Decode("", 6), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
+                CheckFolder(Me.rootPath(0) & StringDecryptor.Decode("", 7), Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2194, New Object() {}))
+                CheckFolder(Me.rootPath(0) & StringDecryptor.Decode("", 5), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
+                CheckFolder(Me.rootPath(0) & StringDecryptor.Decode("", 6), Localizator.SG.Tr(StringDecryptor.Decode("", 4), 2194, New Object() {}))
             End If
         End If
 
         If PlatformCheck.CheckRegistryKey(StringDecryptor.Decode("", 4)) Then
             System.Console.WriteLine(StringDecryptor.Decode("", 0))
             prog = Me.rootPath(0) & StringDecryptor.Decode("", 6)
-            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2195, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2195, New Object() {}))
         End If
 
         If PlatformCheck.CheckRegistryKey(StringDecryptor.Decode("", 6)) Then
             System.Console.WriteLine(StringDecryptor.Decode("", 2))
             prog = Environment.GetEnvironmentVariable(StringDecryptor.Decode("", 4))
-            Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2196, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2196, New Object() {}))
         End If
 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes\Client.Docs.Netok.Document.34.1") Then
@@ -106,14 +106,14 @@ Public Class FileCleaner
 
             prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Classes\Client.Docs.Netok.Document.34.1\shell\open\Command", StringDecryptor.Decode("", 1), "НЕНАШЕЛ"), String)
 
-            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\Software\Classes\Client.Docs.Netok.Document.34.1\shell\open\Command", 2197, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\Software\Classes\Client.Docs.Netok.Document.34.1\shell\open\Command", 2197, New Object() {}))
         End If
 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Microsoft\Shared Documents") Then
             System.Console.WriteLine(StringDecryptor.Decode("", 8))
             prog = DirectCast(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Shared Documents", Localizator.SG.Tr(StringDecryptor.Decode("", 1), 2198, New Object() {}), "НЕНАШЕЛ"), String)
 
-            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Shared Documents", 2198, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Shared Documents", 2198, New Object() {}))
         End If
 
         If PlatformCheck.CheckRegistryKey("SOFTWARE\Classes.exe\shell\open\command") Then
@@ -123,7 +123,7 @@ Public Class FileCleaner
             If prog.Length > 1 Then
                 prog = prog & "\"
             End If
-            Checkpath(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Classes.exe\shell\open\command", 2199, New Object() {}))
+            CheckFolder(prog, Localizator.SG.Tr("HKEY_LOCAL_MACHINE\SOFTWARE\Classes.exe\shell\open\command", 2199, New Object() {}))
 
         End If
 
@@ -150,7 +150,7 @@ Public Class FileCleaner
 
             Dim flprogs As New FileInfo(prog)
             If flprogs.Exists Then
-                Me.Checkpath(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2200, New Object() {}), flprogs.Length)
+                Me.AddItem(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2200, New Object() {}), flprogs.Length)
             End If
 
             Dim prog2 As String = Environment.GetEnvironmentVariable("Appdatas") & "\"
@@ -163,7 +163,7 @@ Public Class FileCleaner
 
                 MyBase.SetStatus(Info.FullName)
                 CheckCancelled()
-                Me.Checkpath(Info.FullName, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2201, New Object() {}), Info.Length)
+                Me.AddItem(Info.FullName, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2201, New Object() {}), Info.Length)
             Next
         Catch e As AbortException
             Throw
@@ -175,7 +175,7 @@ Public Class FileCleaner
     ''' <summary>
     ''' Будет искать не стандартные папки по всем директориям
     ''' </summary>
-    Private Sub Checkpath(ByVal itemPath As String, ByVal BelongsTo As String)
+    Private Sub CheckFolder(ByVal itemPath As String, ByVal BelongsTo As String)
         Try
             System.Console.WriteLine("Path '{0}'", itemPath)
 
@@ -192,7 +192,7 @@ Public Class FileCleaner
                 Try
                     MyBase.SetStatus(Info.FullName)
                     CheckCancelled()
-                    Me.Checkpath(Info.FullName, String.Concat(BelongsTo, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2202, New Object() {})), Info.Length)
+                    Me.AddItem(Info.FullName, String.Concat(BelongsTo, Localizator.SG.Tr(StringDecryptor.Decode("", 8), 2202, New Object() {})), Info.Length)
 
                 Catch e As AbortException
                     Throw
@@ -205,7 +205,7 @@ Public Class FileCleaner
             Dim dirinff() As DirectoryInfo = Inf.GetDirectories()
             For Each dirinfo As DirectoryInfo In dirinff
                 Try
-                    Me.Checkpath(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
+                    Me.AddItem(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
                 Catch e As AbortException
                     Throw
                 Catch e As Exception
@@ -241,7 +241,7 @@ Public Class FileCleaner
     ''' <summary>
     ''' Make plack if we must show file
     ''' </summary>
-    Private Sub Checkpath(ByVal itemPath As String, ByVal BelongsTo As String, ByVal Size As Int64)
+    Private Sub AddItem(ByVal itemPath As String, ByVal BelongsTo As String, ByVal Size As Int64)
         Try
             Dim attr As FileAttributes = File.GetAttributes(itemPath)
             Dim isFile As Boolean = (attr And FileAttributes.Directory) <> FileAttributes.Directory
@@ -273,8 +273,8 @@ Public Class FileCleaner
     ''' <summary>
     ''' If This folder not good - 
     ''' </summary>
-    Private Function CheckFolderName(ByVal itemPath As String) As Boolean
-        CheckFolderName = False
+    Private Function IsShownFile(ByVal itemPath As String) As Boolean
+        IsShownFile = False
         Try
             '' Пропускаем папки автозагрузки в профилях всех пользователей
             Dim fileName As String = Path.GetFileName(itemPath)
@@ -296,21 +296,21 @@ Public Class FileCleaner
 
             If CleanerConfig.Options.SkipSystemFiles = True And CleanerConfig.Options.SkipHiddenFiles = False Then
 
-                If Not isSystemFile Then CheckFolderName = True
-                Return CheckFolderName
+                If Not isSystemFile Then IsShownFile = True
+                Return IsShownFile
             End If
 
             If CleanerConfig.Options.SkipHiddenFiles = True And CleanerConfig.Options.SkipSystemFiles = False Then
 
-                If Not isHiddenFile Then CheckFolderName = True
-                Return CheckFolderName
+                If Not isHiddenFile Then IsShownFile = True
+                Return IsShownFile
             End If
 
 
             If CleanerConfig.Options.SkipSystemFiles = True And CleanerConfig.Options.SkipHiddenFiles = True Then
 
-                If Not isSystemFile And Not isHiddenFile Then CheckFolderName = True
-                Return CheckFolderName
+                If Not isSystemFile And Not isHiddenFile Then IsShownFile = True
+                Return IsShownFile
             End If
 
 
@@ -325,7 +325,7 @@ Public Class FileCleaner
         Catch e As Exception
             ErrorLogger.LogToEventLog(e)
         End Try
-        Return CheckFolderName
+        Return IsShownFile
     End Function
 
 
@@ -488,22 +488,22 @@ Public Class FileCleaner
                 Try
                     MyBase.SetStatus(fileName)
                     CheckCancelled()
-                    If CheckFolderName(fileName) = True Then
+                    If IsShownFile(fileName) = True Then
                         If IsBadFile(fileName) Then
                             ''Расширение определяем по файлу 
                             ext = Path.GetExtension(fileName)
                             If ext IsNot Nothing Then
-                                Checkpath(fileName, ext.ToUpper.Remove(0, 1) & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2202, New Object() {}), CleanerConfig.PathInspector.GetFileSize(fileName))
+                                AddItem(fileName, ext.ToUpper.Remove(0, 1) & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2202, New Object() {}), CleanerConfig.PathInspector.GetFileSize(fileName))
                             End If
                         ElseIf CleanerConfig.Options.BadShortcuts = True AndAlso IsBadShortcut(fileName) Then
-                            Checkpath(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
+                            AddItem(fileName, StringDecryptor.Decode("", 2), CleanerConfig.PathInspector.GetFileSize(fileName))
                         Else
                             If CleanerConfig.Options.EmptyFiles = True Then
                                 If CleanerConfig.PathInspector.GetFileSize(fileName) = 0 _
                                     AndAlso (InStr(fileName.ToLower,
                                                    StringDecryptor.Decode("", 2)) = 0) Then
 
-                                    Checkpath(fileName, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2206, New Object() {}), 0)
+                                    AddItem(fileName, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2206, New Object() {}), 0)
                                 End If
                             End If
                         End If
@@ -540,7 +540,7 @@ Public Class FileCleaner
                             Try
                                 If CleanerConfig.Options.DownloadFolders = True Then
                                     If IsBadFolderName(folder) Then
-                                        Checkpath(folder, StringDecryptor.Decode("", 4), CleanerConfig.PathInspector.GetDirectorySize(folder))
+                                        AddItem(folder, StringDecryptor.Decode("", 4), CleanerConfig.PathInspector.GetDirectorySize(folder))
                                         found = True
                                     End If
                                 End If
@@ -553,7 +553,7 @@ Public Class FileCleaner
                             If Not found AndAlso (CleanerConfig.Options.EmptyFolders) AndAlso (IsOrdinaryFolder(folder)) Then
                                 Try
                                     If Directory.GetFileSystemEntries(folder).Length = 0 Then
-                                        Checkpath(folder, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2207, New Object() {}), 0)
+                                        AddItem(folder, Localizator.SG.Tr(StringDecryptor.Decode("", 3), 2207, New Object() {}), 0)
                                         found = True
                                     End If
                                 Catch e As AbortException

@@ -79,24 +79,24 @@ Public Class RegistryScanner3
         Return False
     End Function
 
-    Private Shared Function Rot13(ByVal S As String) As String
+    Private Shared Function Rot13(ByVal text As String) As String
         Try
             Dim result As String = ""
             Dim ch As Char
             ch = Nothing
-            For i As Integer = 0 To S.Length - 1
-                ch = Convert.ToChar(S.Substring(i, 1))
-                Dim pCode As Integer = Asc(ch)
-                If pCode >= 97 And pCode <= 109 Then
-                    pCode += 13
-                ElseIf pCode >= 110 And pCode <= 122 Then
-                    pCode -= 13
-                ElseIf pCode >= 65 And pCode <= 77 Then
-                    pCode += 13
-                ElseIf pCode >= 78 And pCode <= 90 Then
-                    pCode -= 13
+            For i As Integer = 0 To text.Length - 1
+                ch = Convert.ToChar(text.Substring(i, 1))
+                Dim code As Integer = Asc(ch)
+                If code >= 97 And code <= 109 Then
+                    code += 13
+                ElseIf code >= 110 And code <= 122 Then
+                    code -= 13
+                ElseIf code >= 65 And code <= 77 Then
+                    code += 13
+                ElseIf code >= 78 And code <= 90 Then
+                    code -= 13
                 End If
-                result &= ChrW(pCode)
+                result &= ChrW(code)
             Next
             Return result
         Catch ex As AbortException
@@ -124,10 +124,10 @@ Public Class RegistryScanner3
             If regKey Is Nothing Then Return
             Dim subKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
             If subKey Is Nothing Then Return
-            For Each str As String In subKey.GetSubKeyNames
+            For Each subKeyName As String In subKey.GetSubKeyNames
                 Try
-                    CheckEmptyKey(regKey, keyPath & StringDecryptor.Decode("v", 8) & str)
-                    CheckEmptyKeysRecursive(regKey, keyPath & StringDecryptor.Decode("'", 2) & str)
+                    CheckEmptyKey(regKey, keyPath & StringDecryptor.Decode("v", 8) & subKeyName)
+                    CheckEmptyKeysRecursive(regKey, keyPath & StringDecryptor.Decode("'", 2) & subKeyName)
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
@@ -157,10 +157,10 @@ Public Class RegistryScanner3
             If regKey Is Nothing Then Return
             Dim subKey As RegistryKey = regKey.OpenSubKey(keyPath, False)
             If subKey Is Nothing Then Return
-            For Each str As String In subKey.GetSubKeyNames
+            For Each subKeyName As String In subKey.GetSubKeyNames
                 Try
-                    CheckStrictEmpty(regKey, keyPath & StringDecryptor.Decode("v", 8) & str)
-                    CheckStrictEmptyRecursive(regKey, keyPath & StringDecryptor.Decode("u", 7) & str)
+                    CheckStrictEmpty(regKey, keyPath & StringDecryptor.Decode("v", 8) & subKeyName)
+                    CheckStrictEmptyRecursive(regKey, keyPath & StringDecryptor.Decode("u", 7) & subKeyName)
                 Catch ex As AbortException
                     Throw
                 Catch ex As Exception
@@ -180,10 +180,10 @@ Public Class RegistryScanner3
             MyBase.SetStatus(StringDecryptor.Decode("", 4) & keyPath)
             _rootKey = regKey.OpenSubKey(keyPath, False)
             If _rootKey IsNot Nothing Then
-                For Each str As String In _rootKey.GetValueNames
+                For Each valueName As String In _rootKey.GetValueNames
                     Try
-                        If _rootKey.GetValueKind(str) = RegistryValueKind.String OrElse _rootKey.GetValueKind(str) = RegistryValueKind.ExpandString Then
-                            _subKeyName = CStr(_rootKey.GetValue(str))
+                        If _rootKey.GetValueKind(valueName) = RegistryValueKind.String OrElse _rootKey.GetValueKind(valueName) = RegistryValueKind.ExpandString Then
+                            _subKeyName = CStr(_rootKey.GetValue(valueName))
                         Else
                             _subKeyName = ""
                         End If
@@ -194,11 +194,11 @@ Public Class RegistryScanner3
                         _subKeyName = ""
                     End Try
                     Try
-                        If StartupPathChecker.IsUnsafeStartupPath(str) Then
-                            AddEntry(regKey.Name, keyPath, str, _subKeyName, Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("SnVU", 2), 2227), 2227), 2227), StringDecryptor.Decode("SQQ", 3))
+                        If StartupPathChecker.IsUnsafeStartupPath(valueName) Then
+                            AddEntry(regKey.Name, keyPath, valueName, _subKeyName, Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("SnVU", 2), 2227), 2227), 2227), StringDecryptor.Decode("SQQ", 3))
                             CheckCancelled()
                         ElseIf (_subKeyName <> vbNullString) AndAlso StartupPathChecker.IsUnsafeStartupPath(_subKeyName) Then
-                            AddEntry(regKey.Name, keyPath, str, _subKeyName, Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("SfVU", 6), 2227), 2227), 2227), StringDecryptor.Decode("SUS", 1))
+                            AddEntry(regKey.Name, keyPath, valueName, _subKeyName, Localizator.SG.Tr(Localizator.SG.Tr(Localizator.SG.Tr(StringDecryptor.Decode("SfVU", 6), 2227), 2227), 2227), StringDecryptor.Decode("SUS", 1))
                             CheckCancelled()
                         End If
                     Catch ex As AbortException
@@ -220,21 +220,21 @@ Public Class RegistryScanner3
         Try
             Dim subKey As RegistryKey = regKey.OpenSubKey(keyPath, True)
             If subKey IsNot Nothing Then
-                For Each str As String In subKey.GetSubKeyNames
+                For Each subKeyName As String In subKey.GetSubKeyNames
                     Try
-                        If Not IsExcludedPath(keyPath & StringDecryptor.Decode("v", 2) & str) Then
-                            MyBase.SetStatus(StringDecryptor.Decode("C~vq", 3) & keyPath & StringDecryptor.Decode("", 3) & str)
+                        If Not IsExcludedPath(keyPath & StringDecryptor.Decode("v", 2) & subKeyName) Then
+                            MyBase.SetStatus(StringDecryptor.Decode("C~vq", 3) & keyPath & StringDecryptor.Decode("", 3) & subKeyName)
                             CheckCancelled()
                             If keyPath <> vbNullString Then
-                                If (keyPath & StringDecryptor.Decode("'", 3) & str).ToLower.EndsWith(StringDecryptor.Decode("~", 0)) Then
-                                    ScanKeyValueNames(regKey, keyPath & StringDecryptor.Decode("'", 3) & str)
+                                If (keyPath & StringDecryptor.Decode("'", 3) & subKeyName).ToLower.EndsWith(StringDecryptor.Decode("~", 0)) Then
+                                    ScanKeyValueNames(regKey, keyPath & StringDecryptor.Decode("'", 3) & subKeyName)
                                 Else
-                                    ScanValues(regKey, keyPath & StringDecryptor.Decode("v", 4) & str)
+                                    ScanValues(regKey, keyPath & StringDecryptor.Decode("v", 4) & subKeyName)
                                 End If
-                                ScanSubKeys(regKey, keyPath & StringDecryptor.Decode("w", 5) & str)
+                                ScanSubKeys(regKey, keyPath & StringDecryptor.Decode("w", 5) & subKeyName)
                             Else
-                                ScanValues(regKey, str)
-                                ScanSubKeys(regKey, str)
+                                ScanValues(regKey, subKeyName)
+                                ScanSubKeys(regKey, subKeyName)
                             End If
                         End If
                     Catch ex As AbortException
@@ -311,8 +311,8 @@ Public Class RegistryScanner3
         Try
             _rootKey = regKey.OpenSubKey(keyPath, True)
             If _rootKey IsNot Nothing Then
-                For Each str As String In _rootKey.GetValueNames
-                    _baseKeyName = str
+                For Each valueName As String In _rootKey.GetValueNames
+                    _baseKeyName = valueName
                     MyBase.SetStatus(StringDecryptor.Decode("V{w~q_{}_`Z~siru{", 8) & keyPath & StringDecryptor.Decode("v", 1) & _baseKeyName)
                     CheckCancelled()
                     Try

@@ -80,24 +80,24 @@ Module StartupPathChecker
             If Regex.Split(pc, StringDecryptor.Decode("\=", 1)).Length <> 2 OrElse pc.Length <= 3 Then Return False
 
             If Not PathExists(pc) Then
-                Dim ss As String = Trim(Regex.Match(pc, _pathPattern).ToString)        ' Поиск пути до файла
+                Dim filePath As String = Trim(Regex.Match(pc, _pathPattern).ToString)        ' Поиск пути до файла
 
-                If PathExists(ss) Then Return False    ' проверка нашёл ли движок путь в строке
+                If PathExists(filePath) Then Return False    ' проверка нашёл ли движок путь в строке
 
                 Try
-                    Dim ls As Byte = CByte(pc.Split(New Char() {"."c}).Length)
-                    If ls > 1 Then
-                        If InStr(Trim(pc.Split(New Char() {"."c})(ls - 1)), StringDecryptor.Decode("ð¿¯ýø­Ù¬­×Ú­", 2)) = 0 Then
-                            If InStr(ss, StringDecryptor.Decode(".·Bý", 5), CompareMethod.Binary) > 0 Then ss = Regex.Split(ss, StringDecryptor.Decode("±]ù" & ChrW(&H201D) & "Œjd}†", 2))(0) : ss = Trim(Regex.Match(ss, _pathPattern).ToString)
-                            If InStr(ss, StringDecryptor.Decode("­jjT»­­×", 7)) > 0 Then ss = Regex.Split(ss, StringDecryptor.Decode("±]ù" & ChrW(&H201D) & "Œjd}†", 2))(0) : ss = Trim(Regex.Match(ss, _pathPattern).ToString)
+                    Dim partCount As Byte = CByte(pc.Split(New Char() {"."c}).Length)
+                    If partCount > 1 Then
+                        If InStr(Trim(pc.Split(New Char() {"."c})(partCount - 1)), StringDecryptor.Decode("ð¿¯ýø­Ù¬­×Ú­", 2)) = 0 Then
+                            If InStr(filePath, StringDecryptor.Decode(".·Bý", 5), CompareMethod.Binary) > 0 Then filePath = Regex.Split(filePath, StringDecryptor.Decode("±]ù" & ChrW(&H201D) & "Œjd}†", 2))(0) : filePath = Trim(Regex.Match(filePath, _pathPattern).ToString)
+                            If InStr(filePath, StringDecryptor.Decode("­jjT»­­×", 7)) > 0 Then filePath = Regex.Split(filePath, StringDecryptor.Decode("±]ù" & ChrW(&H201D) & "Œjd}†", 2))(0) : filePath = Trim(Regex.Match(filePath, _pathPattern).ToString)
 
-                            If InStr(Path.GetFileNameWithoutExtension(ss), StringDecryptor.Decode(",¿.çÒ´ùÙÕýØÛÕ", 4)) > 0 AndAlso Trim(Regex.Match(StringDecryptor.Decode("¸ØÙÒÙÖj¬Ù¿­´¤Õ×ÑÖßØ©ÙÙ­¢Û°°ßÛ»", 5) & Path.GetFileNameWithoutExtension(ss), _pathPattern).ToString).ToLower <> StringDecryptor.Decode(",", 1) & Path.GetFileNameWithoutExtension(ss).ToLower Then
-                                ss = Trim(Regex.Match(ss.Replace(Path.GetExtension(ss), ""), _pathPattern).ToString)
+                            If InStr(Path.GetFileNameWithoutExtension(filePath), StringDecryptor.Decode(",¿.çÒ´ùÙÕýØÛÕ", 4)) > 0 AndAlso Trim(Regex.Match(StringDecryptor.Decode("¸ØÙÒÙÖj¬Ù¿­´¤Õ×ÑÖßØ©ÙÙ­¢Û°°ßÛ»", 5) & Path.GetFileNameWithoutExtension(filePath), _pathPattern).ToString).ToLower <> StringDecryptor.Decode(",", 1) & Path.GetFileNameWithoutExtension(filePath).ToLower Then
+                                filePath = Trim(Regex.Match(filePath.Replace(Path.GetExtension(filePath), ""), _pathPattern).ToString)
                             End If
 
                             ' Нашёл ли движок путь до файла в строке
-                            If ss <> "" Then
-                                If PathExists(ss) Then Return False
+                            If filePath <> "" Then
+                                If PathExists(filePath) Then Return False
                                 Return True
                             End If
                         End If
@@ -159,9 +159,9 @@ Module StartupPathChecker
         Next
 
         For Each p As String In pathValue.Split(New Char() {";"c})
-            Dim tpp As String
-            If p.EndsWith(StringDecryptor.Decode("\", 8)) Then tpp = p & pc Else tpp = p & StringDecryptor.Decode("\", 3) & pc
-            If PathExists(tpp) Then Return True
+            Dim candidate As String
+            If p.EndsWith(StringDecryptor.Decode("\", 8)) Then candidate = p & pc Else candidate = p & StringDecryptor.Decode("\", 3) & pc
+            If PathExists(candidate) Then Return True
         Next
         Return False
     End Function
