@@ -369,13 +369,13 @@ Public Module IconExtractor
         Return Nothing
     End Function
     Public Function ToIcon(ByVal bmp As Image) As Icon
-        Dim tmpI As New Bitmap(bmp)
+        Dim bitmap As New Bitmap(bmp)
 
-        Dim hIcon As IntPtr = tmpI.GetHicon
+        Dim hIcon As IntPtr = bitmap.GetHicon
         Dim Icon As Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
         DestroyIcon(hIcon.ToInt32)
 
-        tmpI.Dispose()
+        bitmap.Dispose()
         Return Icon
     End Function
     Public Enum IconSize

@@ -34,22 +34,22 @@ Public NotInheritable Class CleanerConfig
 		Options.Exclusions = New ArrayList()
 		Options.BadFileMasks = New ArrayList()
 		Options.SkippedPaths = New ArrayList()
-		If BooleanSetting.Get(ScanQuick) Then SetArrayOfStringValue()
+		If BooleanSetting.Get(ScanQuick) Then AddQuickScanExclusions()
 
 		Options.ProtectedPaths = New ArrayList()
-		SetDefaultPath()
+		AddProtectedPaths()
 
 		Options.IsInitialized = True
 	End Sub
 
-	Private Shared Sub SetDefaultPath()
+	Private Shared Sub AddProtectedPaths()
 		Options.ProtectedPaths.Add(Environment.SystemDirectory)
 		Options.ProtectedPaths.Add(Environment.GetEnvironmentVariable("programfiles"))
 	End Sub
 
-	Private Shared Sub SetArrayOfStringValue()
-		Dim stringShortcut As String() = "".Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
-		Options.Exclusions.AddRange(stringShortcut)
+	Private Shared Sub AddQuickScanExclusions()
+		Dim exclusions As String() = "".Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
+		Options.Exclusions.AddRange(exclusions)
 	End Sub
 
 	Public Shared Function FormatGigabytes(ByVal size As Long) As String

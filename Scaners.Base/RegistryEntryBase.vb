@@ -29,17 +29,17 @@ Public MustInherit Class RegistryEntryBase
     '''     Проверяет раздел реестры на наличие старой разметки по двежым ключом
     ''' </summary>
     ''' <param name="reg">Корневой раздел реестра</param>
-    ''' <param name="tkeys">Раздел подключа для проверки</param>
-    Protected Function IsEmptyKey(reg As RegistryKey, tkeys As String) As Boolean
+    ''' <param name="keyPath">Раздел подключа для проверки</param>
+    Protected Function IsEmptyKey(reg As RegistryKey, keyPath As String) As Boolean
         SyncLock GetType(RegistryEntryBase)
 
             Try
                 ' Запросим ключы-тразметки
-                Using tkey = reg.OpenSubKey(tkeys, False)
-                    If tkey IsNot Nothing AndAlso tkey.SubKeyCount = 0 Then
-                        If tkey.ValueCount < 2 AndAlso tkey.GetValue("", "") = "" Then
-                            For Each tvn As String In tkey.GetValueNames()
-                                If tvn <> "" Then Return False
+                Using key = reg.OpenSubKey(keyPath, False)
+                    If key IsNot Nothing AndAlso key.SubKeyCount = 0 Then
+                        If key.ValueCount < 2 AndAlso key.GetValue("", "") = "" Then
+                            For Each valueName As String In key.GetValueNames()
+                                If valueName <> "" Then Return False
                             Next
                             Return True
                         End If
@@ -62,20 +62,20 @@ Public MustInherit Class RegistryEntryBase
     '''     Проверяет раздел реестры на наличие старой разметки по одному ключу
     ''' </summary>
     ''' <param name="reg">Корневой раздел реестра</param>
-    ''' <param name="tkeys">Раздел подключа для проверки</param>
-    Protected Function IsEmptyKeyStrict(reg As RegistryKey, tkeys As String) As Boolean
+    ''' <param name="keyPath">Раздел подключа для проверки</param>
+    Protected Function IsEmptyKeyStrict(reg As RegistryKey, keyPath As String) As Boolean
         SyncLock GetType(RegistryEntryBase)
-            Dim tkey As RegistryKey = Nothing
+            Dim key As RegistryKey = Nothing
 
             Try
                 ' Запросим ключы-тразметки
-                tkey = reg.OpenSubKey(tkeys, False)
-                If tkey Is Nothing Then Return False
+                key = reg.OpenSubKey(keyPath, False)
+                If key Is Nothing Then Return False
 
 
-                If tkey.ValueCount < 2 AndAlso tkey.GetValue("", Nothing) Is Nothing Then
-                    For Each tvn As String In tkey.GetValueNames()
-                        If tvn <> "" Then Return False
+                If key.ValueCount < 2 AndAlso key.GetValue("", Nothing) Is Nothing Then
+                    For Each valueName As String In key.GetValueNames()
+                        If valueName <> "" Then Return False
                     Next
                     Return True
                 End If
@@ -85,7 +85,7 @@ Public MustInherit Class RegistryEntryBase
             Catch ex As Exception
                 ErrorLogger.Suppress(ex)
             Finally
-                If tkey IsNot Nothing Then tkey.Close()
+                If key IsNot Nothing Then key.Close()
             End Try
 
             Return False

@@ -36,11 +36,11 @@ Public Class RegistryScanner
             Dim classesKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 7))
             If classesKey Is Nothing Then Exit Sub
 
-            Dim basekey As String() = classesKey.GetSubKeyNames()
+            Dim keyNames As String() = classesKey.GetSubKeyNames()
 
 
-            For n As Integer = 0 To basekey.Length - 1
-                _baseKeyName = basekey(n)
+            For n As Integer = 0 To keyNames.Length - 1
+                _baseKeyName = keyNames(n)
                 Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 3) & _baseKeyName)
 
 
@@ -70,10 +70,10 @@ Public Class RegistryScanner
             Dim AllFileExtensions As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 6))
             If AllFileExtensions Is Nothing Then Exit Sub
 
-            Dim basekey As String() = AllFileExtensions.GetSubKeyNames()
+            Dim keyNames As String() = AllFileExtensions.GetSubKeyNames()
 
-            For n As Integer = 0 To basekey.Length - 1
-                _baseKeyName = basekey(n)
+            For n As Integer = 0 To keyNames.Length - 1
+                _baseKeyName = keyNames(n)
                 Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 1) & _baseKeyName)
 
 
@@ -102,11 +102,11 @@ Public Class RegistryScanner
             Dim TypesRoot As RegistryKey = Registry.ClassesRoot.OpenSubKey(StringDecryptor.Decode("WWGBEN@", 0))
             If TypesRoot Is Nothing Then Exit Sub
 
-            Dim basekey As String() = TypesRoot.GetSubKeyNames()
+            Dim keyNames As String() = TypesRoot.GetSubKeyNames()
 
 
-            For n As Integer = 0 To basekey.Length - 1
-                _baseKeyName = basekey(n)
+            For n As Integer = 0 To keyNames.Length - 1
+                _baseKeyName = keyNames(n)
                 Me.SetStatus(StringDecryptor.Decode("WWGBEN@", 2) & _baseKeyName)
 
                 CheckCancelled()

@@ -22,23 +22,23 @@ Public Class UnselectedItems
 		Return instance
 	End Function
 
-	Public Sub SetItem(ByVal itemTypes As Type, ByVal path As String, ByVal value As Boolean)
-		If (Not items.ContainsKey(itemTypes)) Then
-			items(itemTypes) = New Dictionary(Of String, Boolean)()
+	Public Sub SetItem(ByVal itemType As Type, ByVal path As String, ByVal value As Boolean)
+		If (Not items.ContainsKey(itemType)) Then
+			items(itemType) = New Dictionary(Of String, Boolean)()
 		End If
 
 		If value Then
-			items(itemTypes)(path) = True
+			items(itemType)(path) = True
 		Else
-			items(itemTypes).Remove(path)
+			items(itemType).Remove(path)
 		End If
 	End Sub
 
-	Public Function IsUnselected(ByVal itemTypes As Type, ByVal path As String) As Boolean
-		If (Not items.ContainsKey(itemTypes)) Then Return False
-		Dim types As Dictionary(Of String, Boolean) = items(itemTypes)
-		If (Not types.ContainsKey(path)) Then Return False
-		Return types(path)
+	Public Function IsUnselected(ByVal itemType As Type, ByVal path As String) As Boolean
+		If (Not items.ContainsKey(itemType)) Then Return False
+		Dim paths As Dictionary(Of String, Boolean) = items(itemType)
+		If (Not paths.ContainsKey(path)) Then Return False
+		Return paths(path)
 	End Function
 
 	Private Shared Function TryLoad(ByVal appDataDir As String) As Boolean
