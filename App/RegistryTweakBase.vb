@@ -139,11 +139,9 @@ Public Class RegistryTweakBase
 #Region "Для string var"
 	Public Class RegistryTextHelper
 		Public Shared Function GetTextValue(ByVal subkey As String, ByVal name As String) As String
-			Dim val As String
 			Try
 				_currentSubKey = _baseKey.OpenSubKey(subkey)
-				val = CStr(_currentSubKey.GetValue(name, ""))
-				Return val
+				Return CStr(_currentSubKey.GetValue(name, ""))
 			Catch
 			Finally
 				If _currentSubKey IsNot Nothing Then _currentSubKey.Close()

@@ -225,12 +225,12 @@ Public Class SystemToolLauncher
         End If
         ' Built only after the existence check, so the icon lookup below always gets a path that
         ' was present a moment ago.
-        Dim l_console = New SystemToolLauncher(name, description, path, args, consoleMode)
+        Dim launcher = New SystemToolLauncher(name, description, path, args, consoleMode)
 
         ' Default icon
-        l_console.Icon = IconExtractor.GetShellIcon(path, IconExtractor.IconSize.SmallIcon, Nothing)
+        launcher.Icon = IconExtractor.GetShellIcon(path, IconExtractor.IconSize.SmallIcon, Nothing)
 
-        Return l_console
+        Return launcher
     End Function
     ''' <summary>
     ''' Drops Nothing entries, then sorts with LauncherComparer. If every tool is missing the result

@@ -316,8 +316,7 @@ Public Module IconExtractor
             Dim iconHandle As IntPtr = ExtractIcon(hInstance, FileName, iconindex)
             If iconHandle.ToInt32 = 0 Then Return Nothing
             If iconHandle.ToInt32 = 1 Then Return Nothing
-            Dim Icon As Icon = Icon.FromHandle(iconHandle)
-            Return Icon
+            Return Icon.FromHandle(iconHandle)
         Catch
         End Try
         Return Nothing

@@ -148,18 +148,18 @@ Public Class FileCleaner
             '' Папка некоторых программ 
             Dim prog As String = Environment.GetEnvironmentVariable("Programfiles") & "\"
 
-            Dim flprogs As New FileInfo(prog)
-            If flprogs.Exists Then
-                Me.AddItem(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2200, New Object() {}), flprogs.Length)
+            Dim programFiles As New FileInfo(prog)
+            If programFiles.Exists Then
+                Me.AddItem(prog, Localizator.SG.Tr(StringDecryptor.Decode("", 7), 2200, New Object() {}), programFiles.Length)
             End If
 
-            Dim prog2 As String = Environment.GetEnvironmentVariable("Appdatas") & "\"
-            Dim dirAppdatas As New DirectoryInfo(prog2)
+            Dim appDataPath As String = Environment.GetEnvironmentVariable("Appdatas") & "\"
+            Dim dirAppdatas As New DirectoryInfo(appDataPath)
             If Not dirAppdatas.Exists Then
                 Return
             End If
-            Dim inffiles() As FileInfo = dirAppdatas.GetFiles()
-            For Each Info As FileInfo In inffiles
+            Dim files() As FileInfo = dirAppdatas.GetFiles()
+            For Each Info As FileInfo In files
 
                 MyBase.SetStatus(Info.FullName)
                 CheckCancelled()
@@ -182,12 +182,12 @@ Public Class FileCleaner
             ''Просто ошибочный путь
             If itemPath(0) <> Me.rootPath(0) Then Return
 
-            Dim Inf As New DirectoryInfo(itemPath)
-            If Not Inf.Exists Then Return
-            Dim inffiles() As FileInfo = Inf.GetFiles
-            System.Console.WriteLine("Files '{0}'", inffiles.Length)
+            Dim folder As New DirectoryInfo(itemPath)
+            If Not folder.Exists Then Return
+            Dim files() As FileInfo = folder.GetFiles
+            System.Console.WriteLine("Files '{0}'", files.Length)
 
-            For Each Info As FileInfo In inffiles
+            For Each Info As FileInfo In files
                 System.Console.WriteLine("File '{0}'", Info.FullName)
                 Try
                     MyBase.SetStatus(Info.FullName)
@@ -202,8 +202,8 @@ Public Class FileCleaner
 
             Next
             '' Ищет разные папки
-            Dim dirinff() As DirectoryInfo = Inf.GetDirectories()
-            For Each dirinfo As DirectoryInfo In dirinff
+            Dim subfolders() As DirectoryInfo = folder.GetDirectories()
+            For Each dirinfo As DirectoryInfo In subfolders
                 Try
                     Me.AddItem(dirinfo.FullName, BelongsTo & Localizator.SG.Tr(StringDecryptor.Decode("", 5), 2203, New Object() {}), getDirectorySize(dirinfo))
                 Catch e As AbortException
@@ -225,8 +225,8 @@ Public Class FileCleaner
     ''' </summary>
     Private Shared Function getDirectorySize(ByVal DirInfo As DirectoryInfo) As Int64
         Dim Size As Int64 = 0
-        Dim inffiles() As FileInfo = DirInfo.GetFiles
-        For Each Info As FileInfo In inffiles
+        Dim files() As FileInfo = DirInfo.GetFiles
+        For Each Info As FileInfo In files
             Size = Size + Info.Length
         Next
         '' папки 
